@@ -1,0 +1,10 @@
+namespace MibeNix.LogManager
+{
+    /// <summary>
+    /// Contract for writing one message at a named level such as ERROR or DEBUG.
+    /// </summary>
+    public interface ILogger
+    {
+        void Log(string level, string message);
+    }
+}
