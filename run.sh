@@ -1,0 +1,49 @@
+#!/usr/bin/env bash
+# Installs what is missing, builds, and starts the programs or the tests (see README.md).
+# Usage: bash run.sh test | bash run.sh <program> [arguments]
+set -euo pipefail
+cd "$(dirname "$0")"
+ROOT=$PWD
+export MONO_IOMAP=all TEMP=${TEMP:-/tmp/pririrex} DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+export temp=$TEMP
+mkdir -p "$TEMP"
+
+setup() {
+  local pkgs="mono-devel curl xvfb xauth libgdiplus mono-4.0-service ca-certificates-mono iproute2 dnsutils"
+  if ! dpkg -s $pkgs >/dev/null 2>&1; then
+    apt-get update -qq
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $pkgs >/dev/null
+  fi
+  dotnet build PririRex.sln -nologo -v q -clp:ErrorsOnly
+  # The stand-ins' host names point at this machine.
+  grep -q "panel-backup.example" /etc/hosts ||
+    echo "127.0.0.1 panel-backup.example panel-testing.example download.example" >> /etc/hosts
+}
+
+panel() {   # the web panel stand-in on port 80, started once
+  curl -s -o /dev/null http://panel-backup.example/api/v1/version ||
+    { nohup mono build/PanelServer.exe >> "$TEMP/PanelServer.log" 2>&1 &
+      for _ in $(seq 50); do curl -s -o /dev/null http://panel-backup.example/api/v1/version && break; sleep 0.2; done; }
+}
+
+run_tests() {
+  local passed=0 failed=0 line
+  for asm in PririRex.Tests PririRex.VBTests; do
+    (cd build && mono xunit.console.exe $asm.dll -noappdomain -parallel none) | tee "$TEMP/$asm.out" || true
+    line=$(grep -E "^ *$asm +Total:" "$TEMP/$asm.out" || echo "Total: 0, Errors: 1, Failed: 0, Skipped: 0")
+    t=$(sed -E 's/.*Total: ([0-9]+).*/\1/' <<<"$line"); e=$(sed -E 's/.*Errors: ([0-9]+).*/\1/' <<<"$line")
+    f=$(sed -E 's/.*Failed: ([0-9]+).*/\1/' <<<"$line"); s=$(sed -E 's/.*Skipped: ([0-9]+).*/\1/' <<<"$line")
+    passed=$((passed + t - f - s)); failed=$((failed + f + e))
+  done
+  pkill -f build/PanelServer.exe || true
+  echo "$passed passed, $failed failed"
+  [ "$failed" -eq 0 ]
+}
+
+cmd=${1:-}; shift || true
+setup
+case "$cmd" in
+  test) panel; run_tests ;;
+  cmdconfigure) panel; mono build/pririrex.cmdconfigure.exe "$@" ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass]" >&2; exit 2 ;;
+esac

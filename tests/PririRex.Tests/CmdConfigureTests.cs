@@ -1,0 +1,91 @@
+using System;
+using System.IO;
+using System.Reflection;
+using Newtonsoft.Json.Linq;
+using Xunit;
+
+namespace PririRex.Tests
+{
+    /// <summary>023 pririrex.cmdconfigure.exe: its Main against the panel stand-in.</summary>
+    public class CmdConfigureTests : IDisposable
+    {
+        const string EmailFile = "/Temp/email.txt";   // the Windows folder is "" under Mono
+
+        public CmdConfigureTests()
+        {
+            Panel.Ensure();
+            Directory.CreateDirectory("/Temp");
+            File.WriteAllText(EmailFile, "user@example.com");
+        }
+
+        public void Dispose() => File.Delete(EmailFile);
+
+        static string RunMain(params string[] args)
+        {
+            var main = Assembly.LoadFrom(Panel.BuildDir + "pririrex.cmdconfigure.exe")
+                .GetType("ValneLin.PririRex.CmdConfigure.Program")
+                .GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static);
+            var output = new StringWriter();
+            var before = Console.Out;
+            Console.SetOut(output);
+            try { main.Invoke(null, new object[] { args }); }
+            finally { Console.SetOut(before); }
+            return output.ToString();
+        }
+
+        [Fact]
+        public void NewDeviceIsRegisteredAndTheInstallerStarted()
+        {
+            string id = Panel.SeedDeviceId();
+            string installs = Panel.ReadLog("stand-ins.log");
+
+            Assert.Equal("success", RunMain().Trim());
+
+            var device = JObject.Parse(Panel.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
+            Assert.Equal("user@example.com", (string)device["email"]);
+            Assert.Contains(Environment.MachineName, (string)device["device_name"]);
+            Assert.Equal(ValneLin.PririRex.Culture.CultureInformation.CultureUITwoLetter(), (string)device["geo"]);
+            Assert.Contains("SilentConfigure: Device Succesfully Registered", Panel.ReadLog("pririrex.log"));
+            System.Threading.Thread.Sleep(1500);
+            Assert.True(Panel.ReadLog("stand-ins.log").Length > installs.Length, "pririrex.installer.exe was not started");
+        }
+
+        [Fact]
+        public void KnownDeviceStopsUnlessBypassRegistersANewId()
+        {
+            string id = Panel.SeedDeviceId();
+            RunMain();
+
+            Assert.Equal("Device already exists.", RunMain().Trim());
+            Assert.Equal(id, Panel.StoredDeviceId());
+
+            Assert.Equal("success", RunMain("bypass").Trim());
+            string newId = Panel.StoredDeviceId();
+            Assert.Matches("^[0-9A-F]{64}$", newId);
+            Assert.Contains("user@example.com", Panel.Get($"api/v1/clients/{newId}?api_key=YOUR_API_KEY"));
+        }
+
+        [Fact]
+        public void MissingEmailFileStopsBeforeThePanel()
+        {
+            string id = Panel.SeedDeviceId();
+            File.Delete(EmailFile);
+
+            Assert.Equal("Email.txt file does not exist.", RunMain().Trim());
+            Assert.Equal("NotFound", Panel.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
+        }
+
+        [Fact]
+        public void UnreachablePanelGivesTheRegisterErrorText()
+        {
+            Panel.SeedDeviceId();
+            Panel.Stop();
+            try
+            {
+                string output = RunMain().Trim();
+                Assert.StartsWith("Failed to configure: INVALID_REGISTER - ", output);
+            }
+            finally { Panel.Ensure(); }
+        }
+    }
+}

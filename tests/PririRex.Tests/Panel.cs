@@ -1,0 +1,72 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Threading;
+using Microsoft.Win32;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace PririRex.Tests
+{
+    /// <summary>The web panel stand-in as the tests see it: started when it is not answering.</summary>
+    public static class Panel
+    {
+        public const string Url = "http://panel-backup.example/";
+        public static readonly string BuildDir = AppDomain.CurrentDomain.BaseDirectory;
+        public static readonly string Temp = Environment.GetEnvironmentVariable("temp") ?? Path.GetTempPath();
+
+        // Every test runs the programs in this one process, where the responses that the programs
+        // leave open on error answers would otherwise use up the two connections per host.
+        static Panel() => ServicePointManager.DefaultConnectionLimit = 64;
+
+        public static string Get(string path)
+        {
+            try { return new WebClient().DownloadString(Url + path); }
+            catch (WebException ex) when (ex.Response != null) { return ((HttpWebResponse)ex.Response).StatusCode.ToString(); }
+        }
+
+        public static void Post(string path, string form) =>
+            new WebClient { Headers = { [HttpRequestHeader.ContentType] = "application/x-www-form-urlencoded" } }.UploadString(Url + path, form);
+
+        static bool Alive()
+        {
+            try { Get("api/v1/version"); return true; } catch (WebException) { return false; }
+        }
+
+        public static void Ensure()
+        {
+            if (Alive()) return;
+            Process.Start(new ProcessStartInfo("sh", $"-c \"exec mono '{BuildDir}PanelServer.exe' >> '{Temp}/PanelServer.log' 2>&1\"") { UseShellExecute = false });
+            for (int i = 0; i < 100 && !Alive(); i++) Thread.Sleep(100);
+        }
+
+        public static void Stop()
+        {
+            try { Post("_panel/quit", ""); } catch (WebException) { }
+            for (int i = 0; i < 100 && Alive(); i++) Thread.Sleep(100);
+        }
+
+        /// <summary>Stores a device ID where 005's ReadDeviceID finds it, as an earlier install would.</summary>
+        public static string SeedDeviceId()
+        {
+            string id = Guid.NewGuid().ToString("N").ToUpper();
+            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\ValneLin PririRex"))
+                key.SetValue("params", id);
+            return id;
+        }
+
+        public static string StoredDeviceId()
+        {
+            using (var key = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\ValneLin PririRex"))
+                return key?.GetValue("params") as string;
+        }
+
+        public static string ReadLog(string name)
+        {
+            string path = Path.Combine(Temp, name);
+            return File.Exists(path) ? File.ReadAllText(path) : "";
+        }
+    }
+}
