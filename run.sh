@@ -16,8 +16,8 @@ setup() {
   fi
   dotnet build PririRex.sln -nologo -v q -clp:ErrorsOnly
   # The stand-ins' host names point at this machine.
-  grep -q "panel-backup.example" /etc/hosts ||
-    echo "127.0.0.1 panel-backup.example panel-testing.example download.example" >> /etc/hosts
+  local hosts="panel-backup.example panel-testing.example download.example server-testing.example"
+  grep -q "$hosts" /etc/hosts || echo "127.0.0.1 $hosts" >> /etc/hosts
 }
 
 panel() {   # the web panel stand-in on port 80, started once
@@ -40,10 +40,20 @@ run_tests() {
   [ "$failed" -eq 0 ]
 }
 
+reg() {   # reg 'HKEY_LOCAL_MACHINE\Key' name value: a registry value, as Windows or an installer holds it
+  csharp -e "Microsoft.Win32.Registry.SetValue(@\"$1\", \"$2\", $3);"
+}
+
 cmd=${1:-}; shift || true
 setup
 case "$cmd" in
   test) panel; run_tests ;;
   cmdconfigure) panel; mono build/pririrex.cmdconfigure.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass]" >&2; exit 2 ;;
+  debugtests)
+    export windir=$TEMP/Windows
+    mkdir -p "$windir/Sysnative" && cp build/wuaueng.dll "$windir/Sysnative/"
+    reg 'HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Powershell\3\PowerShellEngine' PowerShellVersion '"5.1.19041.1"'
+    reg 'HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client' Version '"4.8.09032"'
+    mono build/pririrex.debugtests.exe ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests" >&2; exit 2 ;;
 esac

@@ -57,6 +57,16 @@ namespace PririRex.Tests
             return id;
         }
 
+        /// <summary>Sets an HKLM value and writes it out at once, so that a program started next sees it.</summary>
+        public static void SetMachineValue(string keyPath, string name, object value)
+        {
+            using (var key = Registry.LocalMachine.CreateSubKey(keyPath))
+            {
+                key.SetValue(name, value);
+                key.Flush();
+            }
+        }
+
         public static string StoredDeviceId()
         {
             using (var key = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\ValneLin PririRex"))

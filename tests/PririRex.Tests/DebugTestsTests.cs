@@ -1,0 +1,42 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using Microsoft.Win32;
+using Xunit;
+
+namespace PririRex.Tests
+{
+    /// <summary>018 pririrex.debugtests.exe: its report read from the Windows state a start seeds.</summary>
+    public class DebugTestsTests
+    {
+        [Fact]
+        public void ReportReadsEveryLineFromTheSeededState()
+        {
+            string windir = Path.Combine(Panel.Temp, "Windows");
+            Directory.CreateDirectory(Path.Combine(windir, "Sysnative"));
+            File.Copy(Path.Combine(Panel.BuildDir, "wuaueng.dll"), Path.Combine(windir, "Sysnative", "wuaueng.dll"), true);
+            Panel.SetMachineValue(@"SOFTWARE\Microsoft\Powershell\3\PowerShellEngine", "PowerShellVersion", "5.1.19041.1");
+            Panel.SetMachineValue(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client", "Version", "4.8.09032");
+            Panel.SetMachineValue(@"SOFTWARE\ValneLin PririRex", "params", "SEEDED-ID");
+
+            var start = new ProcessStartInfo("mono", Path.Combine(Panel.BuildDir, "pririrex.debugtests.exe"))
+            { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+            start.EnvironmentVariables["windir"] = windir;
+            var p = Process.Start(start);
+            p.StandardInput.Write("x");
+            p.StandardInput.Close();
+            string[] lines = p.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+            p.WaitForExit();
+
+            Assert.Equal(10, lines.Length);
+            string cpu = Array.Find(File.ReadAllLines("/proc/cpuinfo"), l => l.StartsWith("model name"));
+            Assert.EndsWith(cpu.Substring(cpu.IndexOf(':') + 1).Trim(), lines[3].Trim());
+            Assert.EndsWith("5.1.19041.1", lines[5]);
+            Assert.EndsWith("7.9.9600.18970", lines[6]);
+            Assert.EndsWith("4.8.09032", lines[7]);
+            Assert.EndsWith("127.0.0.1", lines[8]);
+            Assert.EndsWith("SEEDED-ID", lines[9]);
+            Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\ValneLin PririRex");
+        }
+    }
+}
