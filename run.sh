@@ -55,5 +55,11 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Powershell\3\PowerShellEngine' PowerShellVersion '"5.1.19041.1"'
     reg 'HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client' Version '"4.8.09032"'
     mono build/pririrex.debugtests.exe ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests" >&2; exit 2 ;;
+  updater)   # registers the update service as its installer would, then starts or restarts it
+    panel
+    [ -z "${RELEASE_VERSION:-}" ] || curl -s -o /dev/null -d "version=$RELEASE_VERSION&msi=${RELEASE_MSI:-}" http://panel-backup.example/_panel/set
+    reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\PririRex Update Service' ImagePath "\"$ROOT/build/pririrex.updaterservice.exe\""
+    mono build/pririrex.updater.exe ;;
+  refresh|check) mono build/pririrex.$cmd.exe "$@" ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check" >&2; exit 2 ;;
 esac

@@ -60,7 +60,7 @@ Public Class Service1
 
             End If
 
-            Dim FileVerInfo = FileVersionInfo.GetVersionInfo(AppDomain.CurrentDomain.BaseDirectory + "pririrex.common.dll")
+            Dim FileVerInfo = FileVersionInfo.GetVersionInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "pririrex.common.dll"))
             CurrentVersion = FileVerInfo.FileMajorPart & "." & FileVerInfo.FileMinorPart & "." & FileVerInfo.FileBuildPart
 
             Common.logfunctions.clog.Update_Log("Current: " & CurrentVersion)

@@ -2,7 +2,8 @@
 // download.example), which is not part of this repository. It answers the routes that the
 // 005 library calls, keeps devices, codes and alerts in memory, and checks the api_key.
 // Usage: mono PanelServer.exe [prefix]   (default http://+:80/)
-// Run-time settings (the version it announces, P9 account tags) are given through /_panel/set;
+// Run-time settings (the version it announces, the MSI file it serves, P9 account tags) are given
+// through /_panel/set;
 // /_panel/quit ends it.
 using System;
 using System.Collections.Generic;
@@ -87,7 +88,12 @@ namespace PanelServer
             }
             if (path == "pririrex/binary/ValneLin-PririRex.msi")
             {
-                Reply(ctx, 200, "MSI " + (Settings["version"] ?? ""));
+                string msi = Settings["msi"];   // the file a run or test gave as the release
+                if (msi == null || !File.Exists(msi)) { Reply(ctx, 404, "Not found"); return; }
+                var bytes = File.ReadAllBytes(msi);
+                ctx.Response.ContentLength64 = bytes.Length;
+                ctx.Response.OutputStream.Write(bytes, 0, bytes.Length);
+                ctx.Response.Close();
                 return;
             }
             if (path == "api/v1/version")

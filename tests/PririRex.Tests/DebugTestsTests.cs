@@ -1,5 +1,4 @@
 using System;
-using System.Diagnostics;
 using System.IO;
 using Microsoft.Win32;
 using Xunit;
@@ -19,14 +18,8 @@ namespace PririRex.Tests
             Panel.SetMachineValue(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client", "Version", "4.8.09032");
             Panel.SetMachineValue(@"SOFTWARE\ValneLin PririRex", "params", "SEEDED-ID");
 
-            var start = new ProcessStartInfo("mono", Path.Combine(Panel.BuildDir, "pririrex.debugtests.exe"))
-            { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
-            start.EnvironmentVariables["windir"] = windir;
-            var p = Process.Start(start);
-            p.StandardInput.Write("x");
-            p.StandardInput.Close();
-            string[] lines = p.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
-            p.WaitForExit();
+            Environment.SetEnvironmentVariable("windir", windir);
+            string[] lines = Panel.Run("pririrex.debugtests.exe", "", "x").Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
 
             Assert.Equal(10, lines.Length);
             string cpu = Array.Find(File.ReadAllLines("/proc/cpuinfo"), l => l.StartsWith("model name"));

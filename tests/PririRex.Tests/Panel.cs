@@ -30,6 +30,28 @@ namespace PririRex.Tests
         public static void Post(string path, string form) =>
             new WebClient { Headers = { [HttpRequestHeader.ContentType] = "application/x-www-form-urlencoded" } }.UploadString(Url + path, form);
 
+        public static void Set(string form) => Post("_panel/set", form);
+
+        /// <summary>Runs a program of build/ as its user does and returns what it printed.</summary>
+        public static string Run(string program, string args = "", string input = null)
+        {
+            var start = new ProcessStartInfo("mono", $"\"{Path.Combine(BuildDir, program)}\" {args}")
+            { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardInput = input != null };
+            using (var p = Process.Start(start))
+            {
+                if (input != null) { p.StandardInput.Write(input); p.StandardInput.Close(); }
+                string output = p.StandardOutput.ReadToEnd();
+                p.WaitForExit();
+                return output;
+            }
+        }
+
+        public static bool WaitFor(Func<bool> condition, int seconds = 20)
+        {
+            for (int i = 0; i < seconds * 10; i++) { if (condition()) return true; Thread.Sleep(100); }
+            return condition();
+        }
+
         static bool Alive()
         {
             try { Get("api/v1/version"); return true; } catch (WebException) { return false; }

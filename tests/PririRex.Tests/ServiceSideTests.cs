@@ -1,0 +1,85 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.ServiceProcess;
+using Xunit;
+
+namespace PririRex.Tests
+{
+    /// <summary>The ValneLin service side: 013 pririrex.updater.exe, 006 pririrex.refresh.exe, 015 pririrex.check.exe.</summary>
+    public class ServiceSideTests
+    {
+        public const string UpdateService = "PririRex Update Service";
+        const string ModuleKey = @"SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module";
+
+        /// <summary>Registers the update service as its installer would; the panel announces this build's version.</summary>
+        public static ServiceController RegisterUpdateService()
+        {
+            Panel.Ensure();
+            Panel.Set("version=1.0.0");
+            Panel.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\" + UpdateService, "ImagePath", "\"" + Path.Combine(Panel.BuildDir, "pririrex.updaterservice.exe") + "\"");
+            return new ServiceController(UpdateService);
+        }
+
+        public static void StopIfRunning(ServiceController sc)
+        {
+            sc.Refresh();
+            if (sc.Status == ServiceControllerStatus.Stopped) return;
+            sc.Stop();
+            sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(20));
+        }
+
+        static int Pid() => int.Parse(File.ReadAllText("/tmp/service-PririRex_Update_Service.lock").Trim());
+
+        [Fact]
+        public void UpdaterStartsAStoppedServiceAndRestartsARunningOne()
+        {
+            var sc = RegisterUpdateService();
+            StopIfRunning(sc);
+            try
+            {
+                Panel.Run("pririrex.updater.exe");
+                sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                int first = Pid();
+
+                Panel.Run("pririrex.updater.exe");
+                sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                Assert.NotEqual(first, Pid());
+            }
+            finally { StopIfRunning(sc); }
+        }
+
+        [Fact]
+        public void RefreshKillsTheServiceProcessOrLogsWhyNot()
+        {
+            string program = Path.Combine(Panel.Temp, "pririrex.service");
+            File.Copy("/bin/sleep", program, true);
+            var service = Process.Start(new ProcessStartInfo(program, "60") { UseShellExecute = false });
+
+            Panel.Run("pririrex.refresh.exe");
+            Assert.True(service.WaitForExit(5000));
+            Assert.EndsWith("]Refresh Success", Panel.ReadLog("pririrex.log").TrimEnd());
+
+            Panel.Run("pririrex.refresh.exe");
+            Assert.EndsWith("]Index was outside the bounds of the array.", Panel.ReadLog("pririrex_errors.log").TrimEnd());
+        }
+
+        [Fact]
+        public void CheckStartsTheInstallerUnlessTheModuleIsAnAutomaticService()
+        {
+            Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(ModuleKey, false);
+            string before = Panel.ReadLog("stand-ins.log");
+            Panel.Run("pririrex.check.exe");
+            Assert.True(Panel.WaitFor(() => Panel.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a missing module");
+
+            Panel.SetMachineValue(ModuleKey, "Start", 3);
+            Panel.SetMachineValue(ModuleKey, "Type", 16);
+            before = Panel.ReadLog("stand-ins.log");
+            Assert.Contains("Installer Started...", Panel.Run("pririrex.check.exe"));
+            Assert.True(Panel.WaitFor(() => Panel.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a manual service");
+
+            Panel.SetMachineValue(ModuleKey, "Start", 2);
+            Assert.Equal("", Panel.Run("pririrex.check.exe"));
+        }
+    }
+}
