@@ -36,6 +36,7 @@ run_tests() {
     passed=$((passed + t - f - s)); failed=$((failed + f + e))
   done
   pkill -f build/PanelServer.exe || true
+  pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
   [ "$failed" -eq 0 ]
 }
@@ -44,10 +45,17 @@ reg() {   # reg 'HKEY_LOCAL_MACHINE\Key' name value: a registry value, as Window
   csharp -e "Microsoft.Win32.Registry.SetValue(@\"$1\", \"$2\", $3);"
 }
 
+xvfb() {   # a display for the Windows Forms programs
+  [ -n "${DISPLAY:-}" ] && return
+  Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &
+  export DISPLAY=:99
+  sleep 1
+}
+
 cmd=${1:-}; shift || true
 setup
 case "$cmd" in
-  test) panel; run_tests ;;
+  test) panel; xvfb; run_tests ;;
   cmdconfigure) panel; mono build/pririrex.cmdconfigure.exe "$@" ;;
   debugtests)
     export windir=$TEMP/Windows
@@ -61,5 +69,11 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\PririRex Update Service' ImagePath "\"$ROOT/build/pririrex.updaterservice.exe\""
     mono build/pririrex.updater.exe ;;
   refresh|check) mono build/pririrex.$cmd.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check" >&2; exit 2 ;;
+  gui)   # the installer registers the ValneLin service; the window needs it
+    panel; xvfb
+    reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Start 2
+    reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Type 16
+    mono build/pririrex.gui.exe ;;
+  notify|uninstaller) panel; xvfb; mono build/pririrex.$cmd.exe "$@" ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only]" >&2; exit 2 ;;
 esac

@@ -223,7 +223,7 @@ Public Class frmMainGUI
             clog.Log_Write("Client forced a refresh to API endpoint.")
             ' Process.Start returns without waiting, so the reload below may still read data from
             ' before the refresh tool finishes.
-            Process.Start(Application.StartupPath & "\" & "pririrex.refresh.exe")
+            Process.Start(IO.Path.Combine(Application.StartupPath, "pririrex.refresh.exe"))
             ParseEverything()
         Catch ex As Exception
             clog.Log_Write("Failed to Refresh")

@@ -41,7 +41,7 @@ Public Class frmDisable
 	Dim uninstall_intercom_safe = LoadedStrings(21)
 	Dim uninstall_complete = LoadedStrings(22)
 	Dim uninstall_intercom_unsure = LoadedStrings(23)
-	Dim uninstall_dont_close = LoadedStrings(35)
+	Dim uninstall_dont_close = LoadedStrings(36)
 
 	Dim warning As String
 	Dim understand As String
@@ -102,7 +102,7 @@ Public Class frmDisable
 			intercom_safe = uninstall_intercom_safe
 			mcomplete = uninstall_complete
 			intercom_unsure = uninstall_intercom_unsure
-			dont_close = deactivate_dont_close
+			dont_close = uninstall_dont_close
 
 		Else
 			requeststring = "Disable"
@@ -114,7 +114,7 @@ Public Class frmDisable
 			intercom_safe = deactivate_intercom_safe
 			mcomplete = deactivate_messagebox
 			intercom_unsure = deactivate_intercom_unsure
-			dont_close = uninstall_dont_close
+			dont_close = deactivate_dont_close
 		End If
 
 		Log_Write(String.Format("{0} Requested.", requeststring))

@@ -3,8 +3,8 @@
 // 005 library calls, keeps devices, codes and alerts in memory, and checks the api_key.
 // Usage: mono PanelServer.exe [prefix]   (default http://+:80/)
 // Run-time settings (the version it announces, the MSI file it serves, P9 account tags) are given
-// through /_panel/set;
-// /_panel/quit ends it.
+// through /_panel/set; /_panel/outbox shows the code it e-mailed a device, /_panel/whitelist
+// stands for an agent whitelisting an application, and /_panel/quit ends it.
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -107,6 +107,20 @@ namespace PanelServer
                 string tag = Settings["p9:" + query["p9_device_id"] + ":" + query["p9_ci"]];
                 if (tag == null) Reply(ctx, 422, "Unknown P9 device");
                 else Reply(ctx, 200, new JObject { ["account_tag"] = tag }.ToString());
+                return;
+            }
+            if (path == "_panel/outbox")   // the e-mail with the last code the panel sent a device
+            {
+                Devices.TryGetValue(query["device"] ?? "", out Device d);
+                Reply(ctx, d?.Code == null ? 404 : 200, d?.Code ?? "No code sent");
+                return;
+            }
+            if (path == "_panel/whitelist")   // an agent whitelists an application in the panel
+            {
+                if (!Devices.TryGetValue(form["device"] ?? "", out Device d)) { Reply(ctx, 404, "Device not found"); return; }
+                d.Whitelist.Add(new JObject { ["application"] = form["application"] });
+                d.Event("whitelist");
+                Reply(ctx, 200, "{}");
                 return;
             }
             if (parts.Length < 4 || parts[0] != "api" || parts[1] != "v1" || parts[2] != "clients")

@@ -13,7 +13,7 @@ namespace PririRex.Tests
 
         public CmdConfigureTests()
         {
-            Panel.Ensure();
+            PanelStub.Ensure();
             Directory.CreateDirectory("/Temp");
             File.WriteAllText(EmailFile, "user@example.com");
         }
@@ -22,7 +22,7 @@ namespace PririRex.Tests
 
         static string RunMain(params string[] args)
         {
-            var main = Assembly.LoadFrom(Panel.BuildDir + "pririrex.cmdconfigure.exe")
+            var main = Assembly.LoadFrom(PanelStub.BuildDir + "pririrex.cmdconfigure.exe")
                 .GetType("ValneLin.PririRex.CmdConfigure.Program")
                 .GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static);
             var output = new StringWriter();
@@ -36,56 +36,56 @@ namespace PririRex.Tests
         [Fact]
         public void NewDeviceIsRegisteredAndTheInstallerStarted()
         {
-            string id = Panel.SeedDeviceId();
-            string installs = Panel.ReadLog("stand-ins.log");
+            string id = PanelStub.SeedDeviceId();
+            string installs = PanelStub.ReadLog("stand-ins.log");
 
             Assert.Equal("success", RunMain().Trim());
 
-            var device = JObject.Parse(Panel.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
+            var device = JObject.Parse(PanelStub.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
             Assert.Equal("user@example.com", (string)device["email"]);
             Assert.Contains(Environment.MachineName, (string)device["device_name"]);
             Assert.Equal(ValneLin.PririRex.Culture.CultureInformation.CultureUITwoLetter(), (string)device["geo"]);
-            Assert.Contains("SilentConfigure: Device Succesfully Registered", Panel.ReadLog("pririrex.log"));
+            Assert.Contains("SilentConfigure: Device Succesfully Registered", PanelStub.ReadLog("pririrex.log"));
             System.Threading.Thread.Sleep(1500);
-            Assert.True(Panel.ReadLog("stand-ins.log").Length > installs.Length, "pririrex.installer.exe was not started");
+            Assert.True(PanelStub.ReadLog("stand-ins.log").Length > installs.Length, "pririrex.installer.exe was not started");
         }
 
         [Fact]
         public void KnownDeviceStopsUnlessBypassRegistersANewId()
         {
-            string id = Panel.SeedDeviceId();
+            string id = PanelStub.SeedDeviceId();
             RunMain();
 
             Assert.Equal("Device already exists.", RunMain().Trim());
-            Assert.Equal(id, Panel.StoredDeviceId());
+            Assert.Equal(id, PanelStub.StoredDeviceId());
 
             Assert.Equal("success", RunMain("bypass").Trim());
-            string newId = Panel.StoredDeviceId();
+            string newId = PanelStub.StoredDeviceId();
             Assert.Matches("^[0-9A-F]{64}$", newId);
-            Assert.Contains("user@example.com", Panel.Get($"api/v1/clients/{newId}?api_key=YOUR_API_KEY"));
+            Assert.Contains("user@example.com", PanelStub.Get($"api/v1/clients/{newId}?api_key=YOUR_API_KEY"));
         }
 
         [Fact]
         public void MissingEmailFileStopsBeforeThePanel()
         {
-            string id = Panel.SeedDeviceId();
+            string id = PanelStub.SeedDeviceId();
             File.Delete(EmailFile);
 
             Assert.Equal("Email.txt file does not exist.", RunMain().Trim());
-            Assert.Equal("NotFound", Panel.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
+            Assert.Equal("NotFound", PanelStub.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"));
         }
 
         [Fact]
         public void UnreachablePanelGivesTheRegisterErrorText()
         {
-            Panel.SeedDeviceId();
-            Panel.Stop();
+            PanelStub.SeedDeviceId();
+            PanelStub.Stop();
             try
             {
                 string output = RunMain().Trim();
                 Assert.StartsWith("Failed to configure: INVALID_REGISTER - ", output);
             }
-            finally { Panel.Ensure(); }
+            finally { PanelStub.Ensure(); }
         }
     }
 }

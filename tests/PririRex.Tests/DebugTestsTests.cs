@@ -11,15 +11,15 @@ namespace PririRex.Tests
         [Fact]
         public void ReportReadsEveryLineFromTheSeededState()
         {
-            string windir = Path.Combine(Panel.Temp, "Windows");
+            string windir = Path.Combine(PanelStub.Temp, "Windows");
             Directory.CreateDirectory(Path.Combine(windir, "Sysnative"));
-            File.Copy(Path.Combine(Panel.BuildDir, "wuaueng.dll"), Path.Combine(windir, "Sysnative", "wuaueng.dll"), true);
-            Panel.SetMachineValue(@"SOFTWARE\Microsoft\Powershell\3\PowerShellEngine", "PowerShellVersion", "5.1.19041.1");
-            Panel.SetMachineValue(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client", "Version", "4.8.09032");
-            Panel.SetMachineValue(@"SOFTWARE\ValneLin PririRex", "params", "SEEDED-ID");
+            File.Copy(Path.Combine(PanelStub.BuildDir, "wuaueng.dll"), Path.Combine(windir, "Sysnative", "wuaueng.dll"), true);
+            PanelStub.SetMachineValue(@"SOFTWARE\Microsoft\Powershell\3\PowerShellEngine", "PowerShellVersion", "5.1.19041.1");
+            PanelStub.SetMachineValue(@"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Client", "Version", "4.8.09032");
+            PanelStub.SetMachineValue(@"SOFTWARE\ValneLin PririRex", "params", "SEEDED-ID");
 
             Environment.SetEnvironmentVariable("windir", windir);
-            string[] lines = Panel.Run("pririrex.debugtests.exe", "", "x").Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+            string[] lines = PanelStub.Run("pririrex.debugtests.exe", "", "x").Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
 
             Assert.Equal(10, lines.Length);
             string cpu = Array.Find(File.ReadAllLines("/proc/cpuinfo"), l => l.StartsWith("model name"));

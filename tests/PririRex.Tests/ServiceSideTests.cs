@@ -15,9 +15,9 @@ namespace PririRex.Tests
         /// <summary>Registers the update service as its installer would; the panel announces this build's version.</summary>
         public static ServiceController RegisterUpdateService()
         {
-            Panel.Ensure();
-            Panel.Set("version=1.0.0");
-            Panel.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\" + UpdateService, "ImagePath", "\"" + Path.Combine(Panel.BuildDir, "pririrex.updaterservice.exe") + "\"");
+            PanelStub.Ensure();
+            PanelStub.Set("version=1.0.0");
+            PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\" + UpdateService, "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "pririrex.updaterservice.exe") + "\"");
             return new ServiceController(UpdateService);
         }
 
@@ -38,11 +38,11 @@ namespace PririRex.Tests
             StopIfRunning(sc);
             try
             {
-                Panel.Run("pririrex.updater.exe");
+                PanelStub.Run("pririrex.updater.exe");
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
                 int first = Pid();
 
-                Panel.Run("pririrex.updater.exe");
+                PanelStub.Run("pririrex.updater.exe");
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
                 Assert.NotEqual(first, Pid());
             }
@@ -52,34 +52,34 @@ namespace PririRex.Tests
         [Fact]
         public void RefreshKillsTheServiceProcessOrLogsWhyNot()
         {
-            string program = Path.Combine(Panel.Temp, "pririrex.service");
+            string program = Path.Combine(PanelStub.Temp, "pririrex.service");
             File.Copy("/bin/sleep", program, true);
             var service = Process.Start(new ProcessStartInfo(program, "60") { UseShellExecute = false });
 
-            Panel.Run("pririrex.refresh.exe");
+            PanelStub.Run("pririrex.refresh.exe");
             Assert.True(service.WaitForExit(5000));
-            Assert.EndsWith("]Refresh Success", Panel.ReadLog("pririrex.log").TrimEnd());
+            Assert.EndsWith("]Refresh Success", PanelStub.ReadLog("pririrex.log").TrimEnd());
 
-            Panel.Run("pririrex.refresh.exe");
-            Assert.EndsWith("]Index was outside the bounds of the array.", Panel.ReadLog("pririrex_errors.log").TrimEnd());
+            PanelStub.Run("pririrex.refresh.exe");
+            Assert.EndsWith("]Index was outside the bounds of the array.", PanelStub.ReadLog("pririrex_errors.log").TrimEnd());
         }
 
         [Fact]
         public void CheckStartsTheInstallerUnlessTheModuleIsAnAutomaticService()
         {
             Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(ModuleKey, false);
-            string before = Panel.ReadLog("stand-ins.log");
-            Panel.Run("pririrex.check.exe");
-            Assert.True(Panel.WaitFor(() => Panel.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a missing module");
+            string before = PanelStub.ReadLog("stand-ins.log");
+            PanelStub.Run("pririrex.check.exe");
+            Assert.True(PanelStub.WaitFor(() => PanelStub.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a missing module");
 
-            Panel.SetMachineValue(ModuleKey, "Start", 3);
-            Panel.SetMachineValue(ModuleKey, "Type", 16);
-            before = Panel.ReadLog("stand-ins.log");
-            Assert.Contains("Installer Started...", Panel.Run("pririrex.check.exe"));
-            Assert.True(Panel.WaitFor(() => Panel.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a manual service");
+            PanelStub.SetMachineValue(ModuleKey, "Start", 3);
+            PanelStub.SetMachineValue(ModuleKey, "Type", 16);
+            before = PanelStub.ReadLog("stand-ins.log");
+            Assert.Contains("Installer Started...", PanelStub.Run("pririrex.check.exe"));
+            Assert.True(PanelStub.WaitFor(() => PanelStub.ReadLog("stand-ins.log").Length > before.Length), "installer not started for a manual service");
 
-            Panel.SetMachineValue(ModuleKey, "Start", 2);
-            Assert.Equal("", Panel.Run("pririrex.check.exe"));
+            PanelStub.SetMachineValue(ModuleKey, "Start", 2);
+            Assert.Equal("", PanelStub.Run("pririrex.check.exe"));
         }
     }
 }

@@ -8,23 +8,23 @@ Public Class UpdaterServiceTests
     Private Shared Function RunService(version As String, msi As String) As String
         Dim sc As ServiceController = ServiceSideTests.RegisterUpdateService()
         ServiceSideTests.StopIfRunning(sc)
-        Panel.Set("version=" & version & "&msi=" & msi)
-        Dim before As Integer = Panel.ReadLog("pririrex_update.log").Length
+        PanelStub.Set("version=" & version & "&msi=" & msi)
+        Dim before As Integer = PanelStub.ReadLog("pririrex_update.log").Length
         Try
             sc.Start()
             sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20))
-            Panel.WaitFor(Function() Panel.ReadLog("pririrex_update.log").Length > before AndAlso
-                              (Panel.ReadLog("pririrex_update.log").Contains("Current:") OrElse Panel.ReadLog("pririrex_errors.log").Contains("UpdateService")))
+            PanelStub.WaitFor(Function() PanelStub.ReadLog("pririrex_update.log").Length > before AndAlso
+                              (PanelStub.ReadLog("pririrex_update.log").Contains("Current:") OrElse PanelStub.ReadLog("pririrex_errors.log").Contains("UpdateService")))
             Threading.Thread.Sleep(1500)
         Finally
             ServiceSideTests.StopIfRunning(sc)
         End Try
-        Return Panel.ReadLog("pririrex_update.log").Substring(before)
+        Return PanelStub.ReadLog("pririrex_update.log").Substring(before)
     End Function
 
     <Fact>
     Public Sub NewerVersionIsDownloadedAndInstalled()
-        Dim msi As String = Path.Combine(Panel.Temp, "release.msi")
+        Dim msi As String = Path.Combine(PanelStub.Temp, "release.msi")
         File.WriteAllText(msi, "release " & Guid.NewGuid().ToString())
         Dim log As String = RunService("9.9.9", msi)
 
@@ -32,7 +32,7 @@ Public Class UpdaterServiceTests
         Assert.Contains("Update Success", log)
         Dim downloaded As String = Path.Combine(Path.GetTempPath(), "ValneLin-PririRex.msi")
         Assert.Equal(File.ReadAllText(msi), File.ReadAllText(downloaded))
-        Assert.Contains("msiexec.exe /i " & downloaded & " /passive", Panel.ReadLog("stand-ins.log"))
+        Assert.Contains("msiexec.exe /i " & downloaded & " /passive", PanelStub.ReadLog("stand-ins.log"))
     End Sub
 
     <Fact>
@@ -44,26 +44,26 @@ Public Class UpdaterServiceTests
 
     <Fact>
     Public Sub FailedDownloadInstallsNothing()
-        Dim installs As Integer = Panel.ReadLog("stand-ins.log").Length
+        Dim installs As Integer = PanelStub.ReadLog("stand-ins.log").Length
         Dim log As String = RunService("9.9.9", "/nonexistent.msi")
         Assert.Contains("Update starting", log)
         Assert.DoesNotContain("Update Success", log)
-        Assert.Contains("DownloadNewMSI: ", Panel.ReadLog("pririrex_errors.log"))
-        Assert.Equal(installs, Panel.ReadLog("stand-ins.log").Length)
+        Assert.Contains("DownloadNewMSI: ", PanelStub.ReadLog("pririrex_errors.log"))
+        Assert.Equal(installs, PanelStub.ReadLog("stand-ins.log").Length)
     End Sub
 
     <Fact>
     Public Sub UnreachablePanelGivesNoVersion()
-        Dim errorsBefore As Integer = Panel.ReadLog("pririrex_errors.log").Length
+        Dim errorsBefore As Integer = PanelStub.ReadLog("pririrex_errors.log").Length
         Dim sc As ServiceController = ServiceSideTests.RegisterUpdateService()
-        Panel.Stop()
+        PanelStub.Stop()
         Try
             sc.Start()
             sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20))
-            Assert.True(Panel.WaitFor(Function() Panel.ReadLog("pririrex_errors.log").Substring(errorsBefore).Contains("Could not parse version")))
+            Assert.True(PanelStub.WaitFor(Function() PanelStub.ReadLog("pririrex_errors.log").Substring(errorsBefore).Contains("Could not parse version")))
         Finally
             ServiceSideTests.StopIfRunning(sc)
-            Panel.Ensure()
+            PanelStub.Ensure()
         End Try
     End Sub
 End Class

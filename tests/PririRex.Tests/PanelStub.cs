@@ -11,7 +11,7 @@ using Xunit;
 namespace PririRex.Tests
 {
     /// <summary>The web panel stand-in as the tests see it: started when it is not answering.</summary>
-    public static class Panel
+    public static class PanelStub
     {
         public const string Url = "http://panel-backup.example/";
         public static readonly string BuildDir = AppDomain.CurrentDomain.BaseDirectory;
@@ -19,7 +19,7 @@ namespace PririRex.Tests
 
         // Every test runs the programs in this one process, where the responses that the programs
         // leave open on error answers would otherwise use up the two connections per host.
-        static Panel() => ServicePointManager.DefaultConnectionLimit = 64;
+        static PanelStub() => ServicePointManager.DefaultConnectionLimit = 64;
 
         public static string Get(string path)
         {
@@ -74,8 +74,7 @@ namespace PririRex.Tests
         public static string SeedDeviceId()
         {
             string id = Guid.NewGuid().ToString("N").ToUpper();
-            using (var key = Registry.LocalMachine.CreateSubKey(@"SOFTWARE\ValneLin PririRex"))
-                key.SetValue("params", id);
+            SetMachineValue(@"SOFTWARE\ValneLin PririRex", "params", id);
             return id;
         }
 
