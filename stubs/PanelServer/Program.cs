@@ -104,7 +104,7 @@ namespace PanelServer
             if (path == "api/v1/p9_details")
             {
                 if (!ApiKeys.Contains(key)) { Reply(ctx, 403, "Invalid api key"); return; }
-                string tag = Settings["p9:" + query["p9_device_id"] + ":" + query["p9_ci"]];
+                string tag = Settings["p9:" + query["p9_ci"]];   // the account of the P9 customer id
                 if (tag == null) Reply(ctx, 422, "Unknown P9 device");
                 else Reply(ctx, 200, new JObject { ["account_tag"] = tag }.ToString());
                 return;
@@ -160,8 +160,6 @@ namespace PanelServer
                     Reply(ctx, 200, Info(dev).ToString());
                     return;
                 case "check":
-                    if (form["device_name"] != null) dev.Name = form["device_name"];
-                    if (form["version"] != null) dev.Version = form["version"];
                     Reply(ctx, 200, Info(dev).ToString());
                     return;
                 case "alert":
