@@ -21,6 +21,7 @@ namespace MibeNix.CipherLib
             LoginEntropy,
             PwdManagerEntropy,
             SecureFolderEntropy,
+            ForJSONStructure,
         }
 
         public static string? GetEntropy(EntropyOption option)
@@ -33,6 +34,8 @@ namespace MibeNix.CipherLib
                     return "<PWD_MANAGER_ENTROPY>";
                 case EntropyOption.SecureFolderEntropy:
                     return "<SECURE_FOLDER_ENTROPY>";
+                case EntropyOption.ForJSONStructure:
+                    return "<JSON_STRUCTURE_ENTROPY>";
                 default:
                     // An undefined enum value throws. In the callers below, this ends in their
                     // catch blocks.

@@ -11,12 +11,22 @@ namespace MibeNix.LogManager
     {
         private static readonly object logLock = new object();
 
+        public enum LogType
+        {
+            ERROR,
+            WARNING,
+            INFO,
+            DEBUG,
+        }
+
+        public static void Log(LogType type, string message) => Log(type.ToString(), message);
+
         /// <summary>
         /// Order matters: a lower index is more severe, and the threshold compares indexes.
         /// </summary>
         private static List<string> LOG_LEVEL_HIERARCHY = new List<string> {
             "ERROR",
-            "WARN",
+            "WARNING",
             "INFO",
             "DEBUG"
         };
@@ -107,7 +117,7 @@ namespace MibeNix.LogManager
             int errorLogLevel = LOG_LEVEL_HIERARCHY.IndexOf(ERROR_LEVEL_LOGGING);
             int currentLogLevel = LOG_LEVEL_HIERARCHY.IndexOf(level);
 
-            // With threshold WARN (1), INFO (2) and DEBUG (3) are dropped.
+            // With threshold WARNING (1), INFO (2) and DEBUG (3) are dropped.
             if (currentLogLevel > errorLogLevel) return;
 
             try
