@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
 export MONO_IOMAP=all TEMP=${TEMP:-/tmp/pririrex} DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
-export temp=$TEMP
+export temp=$TEMP PATH="$ROOT/.tools:$PATH"
 mkdir -p "$TEMP"
 
 setup() {
@@ -14,9 +14,12 @@ setup() {
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $pkgs >/dev/null
   fi
+  # PowerShell, which the MibeNix code runs as powershell.exe
+  [ -x .tools/pwsh ] || dotnet tool install PowerShell --version 7.6.10 --tool-path .tools >/dev/null
+  printf '#!/bin/sh\nexec "$(dirname "$0")/pwsh" "$@"\n' > .tools/powershell.exe && chmod +x .tools/powershell.exe
   dotnet build PririRex.sln -nologo -v q -clp:ErrorsOnly
   # The stand-ins' host names point at this machine.
-  local hosts="panel-backup.example panel-testing.example download.example server-testing.example"
+  local hosts="panel-backup.example panel-testing.example download.example server-testing.example pool.ntp.org"
   grep -q "$hosts" /etc/hosts || echo "127.0.0.1 $hosts" >> /etc/hosts
 }
 
@@ -36,6 +39,7 @@ run_tests() {
     passed=$((passed + t - f - s)); failed=$((failed + f + e))
   done
   pkill -f build/PanelServer.exe || true
+  pkill -f build/NtpServer.exe || true
   pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
   [ "$failed" -eq 0 ]
