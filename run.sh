@@ -78,6 +78,7 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Start 2
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Type 16
     mono build/pririrex.gui.exe ;;
+  update) mono build/MibeNix.Update.exe "$@" ;;
   notify|uninstaller|configure) panel; xvfb; mono build/pririrex.$cmd.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure" >&2; exit 2 ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder>" >&2; exit 2 ;;
 esac

@@ -9,7 +9,7 @@ using MibeNix.LogManager;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using MibeNix.CipherLib;
-using User;
+using static MibeNix.SessionManager.User;
 
 namespace MibeNix.SessionManager
 {

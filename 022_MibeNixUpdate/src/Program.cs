@@ -16,7 +16,7 @@ namespace MibeNix.Update
             try
             {
                 // Exit codes: 0 success, 1 general or move failure, 2 bad arguments, 3 to 5
-                // missing folders, 6 health check or IPC failure.
+                // missing folders, 6 health check or IPC failure (rolled back).
                 if (args.Length < 2)
                 {
                     Logger.error("Invalid arguments. Expected: <installFolder> <stagingFolder>");
@@ -134,14 +134,15 @@ namespace MibeNix.Update
                 }
                 catch (Exception ex)
                 {
+                    // No health answer counts as unhealthy, so the release is rolled back below.
                     Logger.error(ex, "IPC call failed.");
-                    return 6;
+                    resp = new PipeResponse { Status = "error", Result = "IPC call failed" };
                 }
 
                 if (resp == null)
                 {
                     Logger.error("No response from pipe.");
-                    return 6;
+                    resp = new PipeResponse { Status = "error", Result = "no response" };
                 }
 
                 // Only a Result of "OK", in any case, counts as healthy; the Status field is not
