@@ -19,7 +19,7 @@ setup() {
   printf '#!/bin/sh\nexec "$(dirname "$0")/pwsh" "$@"\n' > .tools/powershell.exe && chmod +x .tools/powershell.exe
   dotnet build PririRex.sln -nologo -v q -clp:ErrorsOnly
   # The stand-ins' host names point at this machine.
-  local hosts="panel-backup.example panel-testing.example download.example server-testing.example pool.ntp.org"
+  local hosts="panel-backup.example panel-testing.example download.example server-testing.example pool.ntp.org ast.prod-portal.example"
   grep -q "$hosts" /etc/hosts || echo "127.0.0.1 $hosts" >> /etc/hosts
 }
 
@@ -27,6 +27,22 @@ panel() {   # the web panel stand-in on port 80, started once
   curl -s -o /dev/null http://panel-backup.example/api/v1/version ||
     { nohup mono build/PanelServer.exe >> "$TEMP/PanelServer.log" 2>&1 &
       for _ in $(seq 50); do curl -s -o /dev/null http://panel-backup.example/api/v1/version && break; sleep 0.2; done; }
+}
+
+portal() {   # the portal API stand-in on 443, with a certificate made here and trusted by Mono
+  local dir=/etc/pririrex-portal
+  if [ ! -f $dir/portal.pfx ]; then
+    mkdir -p $dir
+    openssl req -x509 -newkey rsa:2048 -nodes -keyout $dir/portal.key -out $dir/portal.crt -days 365 \
+      -subj "/CN=ast.prod-portal.example" -addext "subjectAltName=DNS:ast.prod-portal.example" 2>/dev/null
+    openssl pkcs12 -export -in $dir/portal.crt -inkey $dir/portal.key -out $dir/portal.pfx -passout pass: \
+      -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1
+    cp $dir/portal.crt /usr/local/share/ca-certificates/pririrex-portal.crt
+    update-ca-certificates >/dev/null 2>&1
+    cert-sync --quiet /etc/ssl/certs/ca-certificates.crt >/dev/null 2>&1
+  fi
+  pgrep -f build/PortalServer.exe >/dev/null ||
+    { nohup mono build/PortalServer.exe $dir/portal.pfx >> "$TEMP/PortalServer.log" 2>&1 & sleep 1; }
 }
 
 run_tests() {
@@ -40,6 +56,7 @@ run_tests() {
   done
   pkill -f build/PanelServer.exe || true
   pkill -f build/NtpServer.exe || true
+  pkill -f build/PortalServer.exe || true
   pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
   [ "$failed" -eq 0 ]
@@ -59,7 +76,7 @@ xvfb() {   # a display for the Windows Forms programs
 cmd=${1:-}; shift || true
 setup
 case "$cmd" in
-  test) panel; xvfb; run_tests ;;
+  test) panel; portal; xvfb; run_tests ;;
   cmdconfigure) panel; mono build/pririrex.cmdconfigure.exe "$@" ;;
   debugtests)
     export windir=$TEMP/Windows

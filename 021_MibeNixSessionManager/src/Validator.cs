@@ -188,7 +188,7 @@ namespace MibeNix.SessionManager
         {
             try
             {
-                var principal = Jwt.ValidateJwtToken(payload, "YOUR_JWT_SIGNING_SECRET_HERE");
+                var principal = Jwt.ValidateJwtToken(payload, Jwt.sct);
                 if (principal == null) return "no principal";
                 IEnumerable<Claim> claims = principal.Claims;
 
