@@ -31,6 +31,10 @@ namespace PririRex.Tests
         }
 
         public static void Stop() => Process.Start("pkill", "-f NtpServer.exe").WaitForExit();
+
+        /// <summary>Lets the next network-time call ask the server instead of Jwt's five-minute cache.</summary>
+        public static void ExpireCache() =>
+            typeof(Jwt).GetField("_cacheExpiry", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static).SetValue(null, DateTime.MinValue);
     }
 
     public static class Callable
@@ -113,6 +117,7 @@ namespace PririRex.Tests
         public async Task NetworkTimeComesFromNtpOrIsNull()
         {
             Ntp.Stop();
+            Ntp.ExpireCache();
             Assert.Null(await Jwt.GetNetworkUnixTimestampAsync());
             Ntp.Start(120);
             try

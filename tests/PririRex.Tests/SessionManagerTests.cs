@@ -58,6 +58,7 @@ namespace PririRex.Tests
         public async Task ClockDriftSwitchesToNetworkTimeAndResyncs()
         {
             Ntp.Start(120);
+            Ntp.ExpireCache();
             try
             {
                 PririRexData.useNetworkTimestamp = false;
