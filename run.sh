@@ -45,6 +45,25 @@ portal() {   # the portal API stand-in on 443, with a certificate made here and 
     { nohup mono build/PortalServer.exe $dir/portal.pfx >> "$TEMP/PortalServer.log" 2>&1 & sleep 1; }
 }
 
+# The DNS server runs in its own network namespace, whose resolv.conf names the host end of a
+# veth pair, where the upstream DNS stand-in answers from a zone table.
+NS=pririrex-dns NS_HOST=10.53.0.1 NS_DNS=10.53.0.2
+dnsns() {   # dnsns <zone file>
+  if ! ip netns list | grep -qw $NS; then
+    ip netns add $NS
+    ip link add pr-host type veth peer name pr-dns
+    ip link set pr-dns netns $NS
+    ip addr add $NS_HOST/24 dev pr-host && ip link set pr-host up
+    ip netns exec $NS sh -c "ip addr add $NS_DNS/24 dev pr-dns && ip link set pr-dns up && ip link set lo up"
+  fi
+  mkdir -p /etc/netns/$NS
+  echo "nameserver $NS_HOST" > /etc/netns/$NS/resolv.conf
+  { grep -v "ast.prod-portal.example" /etc/hosts; echo "$NS_HOST ast.prod-portal.example"; } > /etc/netns/$NS/hosts
+  pkill -f build/UpstreamDns.exe || true
+  nohup mono build/UpstreamDns.exe $NS_HOST "$1" >> "$TEMP/UpstreamDns.log" 2>&1 &
+  sleep 1
+}
+
 run_tests() {
   local passed=0 failed=0 line
   for asm in PririRex.Tests PririRex.VBTests; do
@@ -57,6 +76,8 @@ run_tests() {
   pkill -f build/PanelServer.exe || true
   pkill -f build/NtpServer.exe || true
   pkill -f build/PortalServer.exe || true
+  pkill -f build/UpstreamDns.exe || true
+  ip netns pids $NS 2>/dev/null | xargs -r kill || true
   pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
   [ "$failed" -eq 0 ]
@@ -96,6 +117,10 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Type 16
     mono build/pririrex.gui.exe ;;
   update) mono build/MibeNix.Update.exe "$@" ;;
+  dns)   # dns <zone file> [<rules.json>]: upstream names, and the blocklist to encrypt into bds.dat
+    portal; dnsns "$1"
+    [ -z "${2:-}" ] || mono build/RulesWriter.exe "$2"
+    ip netns exec $NS env MONO_IOMAP=all TEMP="$TEMP" temp="$TEMP" mono build/pririrex.dns.exe ;;
   notify|uninstaller|configure) panel; xvfb; mono build/pririrex.$cmd.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder>" >&2; exit 2 ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder> | dns <zone file> [rules.json]" >&2; exit 2 ;;
 esac

@@ -662,9 +662,13 @@ namespace DnsBlockerServer
         {
             try
             {
-                // The reply starts as a copy of the query, so the ID, the question section and its
-                // counts stay as the client sent them.
-                var response = new List<byte>(originalQuery);
+                // The reply starts as a copy of the query's header and question, so the ID and the
+                // question stay as the client sent them; records after the question (an EDNS OPT
+                // record, say) are left out, so the answer follows the question directly.
+                int questionEnd = 12;
+                while (originalQuery[questionEnd] != 0) questionEnd += originalQuery[questionEnd] + 1;
+                var response = new List<byte>(originalQuery.Take(questionEnd + 5));
+                response[8] = response[9] = response[10] = response[11] = 0x00;
 
                 // Set response flags
                 response[2] = (byte)(response[2] | 0x84); // Set QR and AA flags
@@ -672,9 +676,9 @@ namespace DnsBlockerServer
                 // the query's value, normally 0.
                 response[3] = (byte)(response[3] & 0x7F); // Clear RA bit
 
-                // Set answer count to 1
+                // One answer for an A query; other types get an empty answer section
                 response[6] = 0x00;
-                response[7] = 0x01;
+                response[7] = (byte)(query.Type == 1 ? 0x01 : 0x00);
 
                 // Add answer record
                 if (query.Type == 1) // A record

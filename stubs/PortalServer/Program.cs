@@ -1,6 +1,6 @@
 // STAND-IN for the MibeNix portal API (https://ast.prod-portal.example/api/v1/, mapped to
 // 127.0.0.1 by the scripts), which is not part of this repository. HTTPS with the certificate
-// the scripts make (a PKCS#12 file given as the first argument) on port 443. It checks the
+// the scripts make (a PKCS#12 file given as the first argument) on port 443 of this machine. It checks the
 // apikey, e-mails (keeps) a fresh code per identifier, confirms codes, keeps passwords, protection
 // state and alerts, and stamps every reply with the current time.
 // Test side: GET /_portal/code?identifier=… (the mail), GET /_portal/alerts, GET /_portal/device?id=…,
@@ -31,7 +31,7 @@ static class Program
     static void Main(string[] args)
     {
         var cert = new X509Certificate2(args[0], "");
-        var listener = new TcpListener(IPAddress.Loopback, args.Length > 1 ? int.Parse(args[1]) : 443);
+        var listener = new TcpListener(IPAddress.Any, args.Length > 1 ? int.Parse(args[1]) : 443);   // also the DNS namespace reaches it
         listener.Start();
         Console.WriteLine("PortalServer listening on " + listener.LocalEndpoint);
         while (true)
