@@ -97,7 +97,7 @@ xvfb() {   # a display for the Windows Forms programs
 cmd=${1:-}; shift || true
 setup
 case "$cmd" in
-  test) panel; portal; xvfb; run_tests ;;
+  test) panel; portal; dnsns tests/data/zone.txt; xvfb; run_tests ;;
   cmdconfigure) panel; mono build/pririrex.cmdconfigure.exe "$@" ;;
   debugtests)
     export windir=$TEMP/Windows
