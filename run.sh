@@ -77,6 +77,8 @@ run_tests() {
   pkill -f build/NtpServer.exe || true
   pkill -f build/PortalServer.exe || true
   pkill -f build/UpstreamDns.exe || true
+  pkill -f mono-service.exe && sleep 2 || true   # services the tests started (their OnStop runs)
+  pkill -f pririrex.dns.exe || true
   ip netns pids $NS 2>/dev/null | xargs -r kill || true
   pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
@@ -117,10 +119,15 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Type 16
     mono build/pririrex.gui.exe ;;
   update) mono build/MibeNix.Update.exe "$@" ;;
+  service)   # registers the protection service as its installer would, then starts (or stops) it
+    pkill -f build/UpstreamDns.exe || true
+    reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\PririRex.Service' ImagePath "\"$ROOT/build/PririRex.Service.exe\""
+    action=${1:-start}
+    csharp -r:build/ServiceControl.dll -e "var sc = new System.ServiceProcess.ServiceController(\"PririRex.Service\"); sc.${action^}(); sc.WaitForStatus(System.ServiceProcess.ServiceControllerStatus.$([ "$action" = stop ] && echo Stopped || echo Running), TimeSpan.FromSeconds(30)); Console.WriteLine(sc.Status);" ;;
   dns)   # dns <zone file> [<rules.json>]: upstream names, and the blocklist to encrypt into bds.dat
     portal; dnsns "$1"
     [ -z "${2:-}" ] || mono build/RulesWriter.exe "$2"
     ip netns exec $NS env MONO_IOMAP=all TEMP="$TEMP" temp="$TEMP" mono build/pririrex.dns.exe ;;
   notify|uninstaller|configure) panel; xvfb; mono build/pririrex.$cmd.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder> | dns <zone file> [rules.json]" >&2; exit 2 ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder> | dns <zone file> [rules.json] | service [stop]" >&2; exit 2 ;;
 esac

@@ -1,0 +1,100 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.ServiceProcess;
+using MibeNix.IPC;
+using MibeNix.Service;
+using Microsoft.Win32;
+using Xunit;
+
+namespace PririRex.Tests
+{
+    /// <summary>020 PririRex.Service.exe, started through the service-control stand-in under mono-service.</summary>
+    public class ProtectionServiceTests
+    {
+        const string Interfaces = @"SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces";
+
+        /// <summary>Reads (or first sets) an adapter's name servers in a fresh process, as another program does.</summary>
+        static string NameServer(string id, string set = null)
+        {
+            string script = Path.Combine(PanelStub.Temp, "nameserver.csx");
+            File.WriteAllText(script, $@"var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""{Interfaces}\{id}"");
+{(set == null ? "" : $@"k.SetValue(""NameServer"", ""{set}""); k.Flush();")}
+System.Console.Write(k.GetValue(""NameServer""));");
+            var p = Process.Start(new ProcessStartInfo("csharp", script) { UseShellExecute = false, RedirectStandardOutput = true });
+            string value = p.StandardOutput.ReadToEnd();
+            p.WaitForExit();
+            return value.Trim();
+        }
+
+        static string[] Adapters()
+        {
+            using (var key = Registry.LocalMachine.OpenSubKey(Interfaces))
+                return key.GetSubKeyNames();
+        }
+
+        static int DnsPid() => Process.GetProcesses().Where(p => { try { return File.ReadAllText($"/proc/{p.Id}/cmdline").Contains("pririrex.dns.exe"); } catch { return false; } })
+            .Select(p => p.Id).FirstOrDefault();
+
+        [Fact]
+        public void StartPointsDnsHereRespawnsWatchesAndStopRestores()
+        {
+            // The DNS server binds port 53 here, where the upstream stand-in of the DNS tests listens.
+            Process.Start("pkill", "-f UpstreamDns.exe").WaitForExit();
+            new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration").Get();
+            foreach (string id in Adapters()) PanelStub.SetMachineValue($@"{Interfaces}\{id}", "NameServer", "10.1.1.1,10.1.1.2");
+            PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
+            var sc = new ServiceController("PririRex.Service");
+            string adapter = Adapters()[0];
+            try
+            {
+                sc.Start();
+                sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                Assert.True(PanelStub.WaitFor(() => NameServer(adapter) == "127.0.0.1,10.1.1.1,10.1.1.2"), NameServer(adapter));
+                Assert.True(PanelStub.WaitFor(() => DnsPid() != 0), "pririrex.dns.exe not started");
+
+                int first = DnsPid();
+                Process.Start("kill", "-9 " + first).WaitForExit();
+                Assert.True(PanelStub.WaitFor(() => DnsPid() != 0 && DnsPid() != first), "pririrex.dns.exe not respawned");
+
+                NameServer(adapter, "9.9.9.9");
+                Assert.True(PanelStub.WaitFor(() => NameServer(adapter).StartsWith("127.0.0.1")), "the watcher did not point the adapter back");
+            }
+            finally
+            {
+                ServiceSideTests.StopIfRunning(sc);
+                string zone = Path.Combine(PanelStub.BuildDir, "..", "tests", "data", "zone.txt");
+                Process.Start(new ProcessStartInfo("sh", $"-c \"exec mono '{PanelStub.BuildDir}UpstreamDns.exe' 10.53.0.1 '{zone}' >> '{PanelStub.Temp}/UpstreamDns.log' 2>&1\"") { UseShellExecute = false });
+            }
+            Assert.Equal(0, DnsPid());
+            Assert.Equal("10.1.1.1,10.1.1.2", NameServer(adapter));
+        }
+
+        [Fact]
+        public void PipeFunctionsAnswerThroughTheInvoker()
+        {
+            FunctionInvoker.RegisterType(typeof(PririRexService));
+            Assert.Equal(("ok", "DNS server not running"), FunctionInvoker.Invoke("HealthCheck", null));
+            Assert.Equal(("ok", "OK"), FunctionInvoker.Invoke("RemoveProtection", null));
+            var answer = (PipeResponse)typeof(PririRexService).GetMethod("Answer", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { new PipeRequest { Type = "ping" } });
+            Assert.Equal(("ok", "pong"), (answer.Status, answer.Result));
+        }
+
+        [Fact]
+        public void PendingRenamesNamingPririrexAreDropped()
+        {
+            const string session = @"SYSTEM\CurrentControlSet\Control\Session Manager";
+            using (var key = Registry.LocalMachine.CreateSubKey(session))
+                key.SetValue("PendingFileRenameOperations", new[] { @"\??\C:\a.tmp", @"\??\C:\a2.tmp", @"\??\C:\Pririrex\x.dll", @"\??\C:\Pririrex\y.dll", @"\??\C:\b.tmp", @"\??\C:\c.tmp" }, RegistryValueKind.MultiString);
+            PendingOpsCleaner.RemovePririrexEntries();
+            using (var key = Registry.LocalMachine.OpenSubKey(session))
+                Assert.Equal(new[] { @"\??\C:\a.tmp", @"\??\C:\a2.tmp", @"\??\C:\b.tmp", @"\??\C:\c.tmp" }, (string[])key.GetValue("PendingFileRenameOperations"));
+
+            var block = typeof(PririRexService).Assembly.GetType("MibeNix.Service.Dns").GetMethod("BlockDomains");
+            Assert.Equal("127.0.0.1 a.example" + Environment.NewLine + "127.0.0.1 b.example" + Environment.NewLine, block.Invoke(null, new object[] { "a.example;b.example" }));
+        }
+    }
+}
