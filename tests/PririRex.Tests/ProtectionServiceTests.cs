@@ -73,6 +73,37 @@ System.Console.Write(k.GetValue(""NameServer""));");
         }
 
         [Fact]
+        public void RespawnGatesCoolDownBurstsAndStopAfterSix()
+        {
+            var dns = typeof(PririRexService).Assembly.GetType("MibeNix.Service.Dns");
+            FieldInfo F(string name) => dns.GetField(name, BindingFlags.NonPublic | BindingFlags.Static);
+            var schedule = dns.GetMethod("ScheduleDnsRespawn");
+            var exits = (System.Collections.Generic.Queue<DateTime>)F("_dnsExitTimes").GetValue(null);
+            try
+            {
+                for (int i = 0; i < 3; i++) exits.Enqueue(DateTime.UtcNow);
+                schedule.Invoke(null, new object[] { false });   // a fourth exit within 10 s: a burst
+                Assert.InRange(((DateTime)F("_dnsNextAllowedRespawnUtc").GetValue(null) - DateTime.UtcNow).TotalSeconds, 55, 60);
+
+                F("_dnsRespawnCount").SetValue(null, 3);
+                schedule.Invoke(null, new object[] { false });   // a burst after three respawns
+                Assert.InRange(((DateTime)F("_dnsNextAllowedRespawnUtc").GetValue(null) - DateTime.UtcNow).TotalSeconds, 295, 300);
+
+                F("_dnsRespawnCount").SetValue(null, 6);
+                schedule.Invoke(null, new object[] { false });
+                Assert.True((bool)F("_dnsRespawnDisabled").GetValue(null));
+            }
+            finally
+            {
+                ((System.Threading.CancellationTokenSource)F("_dnsRespawnCts").GetValue(null))?.Cancel();
+                F("_dnsRespawnDisabled").SetValue(null, false);
+                F("_dnsRespawnCount").SetValue(null, 0);
+                F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.MinValue);
+                exits.Clear();
+            }
+        }
+
+        [Fact]
         public void PipeFunctionsAnswerThroughTheInvoker()
         {
             FunctionInvoker.RegisterType(typeof(PririRexService));
