@@ -41,12 +41,13 @@ System.Console.Write(k.GetValue(""NameServer""));");
         [Fact]
         public void StartPointsDnsHereRespawnsWatchesAndStopRestores()
         {
+            PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
+            var sc = new ServiceController("PririRex.Service");
+            ServiceSideTests.StopIfRunning(sc);   // the updater's rollback starts it
             // The DNS server binds port 53 here, where the upstream stand-in of the DNS tests listens.
             Process.Start("pkill", "-f UpstreamDns.exe").WaitForExit();
             new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration").Get();
             foreach (string id in Adapters()) PanelStub.SetMachineValue($@"{Interfaces}\{id}", "NameServer", "10.1.1.1,10.1.1.2");
-            PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
-            var sc = new ServiceController("PririRex.Service");
             string adapter = Adapters()[0];
             try
             {
