@@ -79,6 +79,7 @@ run_tests() {
   pkill -f build/UpstreamDns.exe || true
   pkill -f mono-service.exe && sleep 2 || true   # services the tests started (their OnStop runs)
   pkill -f pririrex.dns.exe || true
+  pkill -f build/PririRex.exe || true
   ip netns pids $NS 2>/dev/null | xargs -r kill || true
   pkill -f "Xvfb :99" || true
   echo "$passed passed, $failed failed"
@@ -119,6 +120,7 @@ case "$cmd" in
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module' Type 16
     mono build/pririrex.gui.exe ;;
   update) mono build/MibeNix.Update.exe "$@" ;;
+  pririrex) portal; xvfb; mono build/PririRex.exe "$@" ;;   # [/minimized] [/skipmutex]
   service)   # registers the protection service as its installer would, then starts (or stops) it
     pkill -f build/UpstreamDns.exe || true
     reg 'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\PririRex.Service' ImagePath "\"$ROOT/build/PririRex.Service.exe\""
@@ -129,5 +131,5 @@ case "$cmd" in
     [ -z "${2:-}" ] || mono build/RulesWriter.exe "$2"
     ip netns exec $NS env MONO_IOMAP=all TEMP="$TEMP" temp="$TEMP" mono build/pririrex.dns.exe ;;
   notify|uninstaller|configure) panel; xvfb; mono build/pririrex.$cmd.exe "$@" ;;
-  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder> | dns <zone file> [rules.json] | service [stop]" >&2; exit 2 ;;
+  *) echo "usage: bash run.sh test | cmdconfigure [bypass] | debugtests | updater | refresh | check | gui | notify <command line> | uninstaller [--disable-only] | configure | update <installFolder> <stagingFolder> | pririrex [/minimized] | dns <zone file> [rules.json] | service [stop]" >&2; exit 2 ;;
 esac

@@ -1,11 +1,13 @@
 // STAND-IN for the MibeNix portal API (https://ast.prod-portal.example/api/v1/, mapped to
 // 127.0.0.1 by the scripts), which is not part of this repository. HTTPS with the certificate
-// the scripts make (a PKCS#12 file given as the first argument) on port 443 of this machine. It checks the
+// the scripts make (a PKCS#12 file given as the first argument) on port 443 of this machine, and the
+// web UI (https://ast.prod-portal.example:88/) on port 88: a plain page, whose request headers it
+// keeps (GET /_portal/webui answers the last ones and how many pages were asked for). It checks the
 // apikey, e-mails (keeps) a fresh code per identifier, confirms codes, keeps passwords, protection
 // state and alerts, and stamps every reply with the current time.
 // Test side: GET /_portal/code?identifier=… (the mail), GET /_portal/alerts, GET /_portal/device?id=…,
 // POST /_portal/set with {"mode": "stale"|"null"|""} to answer with an old stamp or a null payload.
-// Usage: mono PortalServer.exe <cert.pfx> [port]
+// Usage: mono PortalServer.exe <cert.pfx>
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -27,18 +29,20 @@ static class Program
     static readonly JArray Alerts = new JArray();
     static readonly Random Rng = new Random();
     static string mode = "";
+    static JObject webUiHeaders = new JObject();
+    static int webUiPages;
 
     static void Main(string[] args)
     {
         var cert = new X509Certificate2(args[0], "");
-        var listener = new TcpListener(IPAddress.Any, args.Length > 1 ? int.Parse(args[1]) : 443);   // also the DNS namespace reaches it
-        listener.Start();
-        Console.WriteLine("PortalServer listening on " + listener.LocalEndpoint);
-        while (true)
+        foreach (int port in new[] { 443, 88 })
         {
-            var client = listener.AcceptTcpClient();
-            Task.Run(() => Serve(client, cert));
+            var listener = new TcpListener(IPAddress.Any, port);   // also the DNS namespace reaches it
+            listener.Start();
+            Console.WriteLine("PortalServer listening on " + listener.LocalEndpoint);
+            Task.Run(() => { while (true) { var client = listener.AcceptTcpClient(); Task.Run(() => Serve(client, cert)); } });
         }
+        System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
     }
 
     static void Serve(TcpClient client, X509Certificate2 cert)
@@ -53,17 +57,28 @@ static class Program
                 string[] requestLine = reader.ReadLine().Split(' ');
                 int length = 0;
                 string line;
+                var headers = new JObject();
                 while (!string.IsNullOrEmpty(line = reader.ReadLine()))
+                {
+                    headers[line.Split(':')[0]] = line.Substring(line.IndexOf(':') + 1).Trim();
                     if (line.StartsWith("Content-Length:", StringComparison.OrdinalIgnoreCase)) length = int.Parse(line.Substring(15).Trim());
+                }
                 var body = new char[length];
                 for (int read = 0; read < length;) read += reader.Read(body, read, length - read);
                 string path = requestLine[1];
                 int status = 200;
                 string reply;
-                lock (Codes) reply = Handle(requestLine[0], path, new string(body), ref status);
+                string type = "application/json";
+                if (((IPEndPoint)client.Client.LocalEndPoint).Port == 88)
+                {
+                    lock (Codes) { webUiHeaders = headers; webUiPages++; }
+                    reply = "<html><head><title>PririRex</title></head><body>PririRex web UI (portal stand-in)</body></html>";
+                    type = "text/html";
+                }
+                else lock (Codes) reply = Handle(requestLine[0], path, new string(body), ref status);
                 Console.WriteLine($"{requestLine[0]} {path} {new string(body)} -> {reply}");
                 byte[] bytes = Encoding.UTF8.GetBytes(reply);
-                byte[] head = Encoding.ASCII.GetBytes($"HTTP/1.1 {status} OK\r\nContent-Type: application/json\r\nContent-Length: {bytes.Length}\r\nConnection: close\r\n\r\n");
+                byte[] head = Encoding.ASCII.GetBytes($"HTTP/1.1 {status} OK\r\nContent-Type: {type}\r\nContent-Length: {bytes.Length}\r\nConnection: close\r\n\r\n");
                 ssl.Write(head);
                 ssl.Write(bytes);
                 ssl.Flush();
@@ -93,6 +108,7 @@ static class Program
             case "/_portal/code": return Codes.TryGetValue(query["identifier"], out string c) ? c : "";
             case "/_portal/alerts": return Alerts.ToString();
             case "/_portal/device": return new JObject { ["protection"] = Protection.TryGetValue(query["id"], out bool on) ? on : true }.ToString();
+            case "/_portal/webui": return new JObject { ["pages"] = webUiPages, ["headers"] = webUiHeaders }.ToString();
             case "/_portal/set": mode = (string)JObject.Parse(body)["mode"] ?? ""; return "{}";
         }
         if (!path.StartsWith("/api/v1/")) { status = 404; return "{}"; }

@@ -7,7 +7,7 @@ using Newtonsoft.Json;
 using MibeNix.LogManager;
 using CefSharp.WinForms;
 using CefSharp;
-using static MibeNix.GUI.Classes.FormWindow;
+using static MibeNix.GUI.FormWindow;
 using Newtonsoft.Json.Linq;
 
 namespace MibeNix.GUI.Classes
