@@ -24,6 +24,8 @@ namespace InstallerApp.Localization
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>
         {
             { "dialogs.cancelbutton", "Cancel" },
+            { "dialogs.cancel_confirmation.message", "Er du sikker på, at du vil annullere installationen? Den igangværende proces stoppes." },
+            { "dialogs.cancel_confirmation.title", "Annuller installation" },
             { "dialogs.closebutton", "Close" },
             { "dialogs.could_not_determine_version", "Kunne ikke bestemme installeret version: {0}" },
             { "dialogs.installation_cancelled_current", "Installation afbrudt, nuværende version af PririRex installeret" },

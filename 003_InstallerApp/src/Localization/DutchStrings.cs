@@ -22,6 +22,8 @@ namespace InstallerApp.Localization
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>
         {
             { "dialogs.cancelbutton", "Cancel" },
+            { "dialogs.cancel_confirmation.message", "Weet je zeker dat je de installatie wilt annuleren? Het huidige proces wordt gestopt." },
+            { "dialogs.cancel_confirmation.title", "Installatie annuleren" },
             { "dialogs.closebutton", "Close" },
             { "dialogs.could_not_determine_version", "Kon geïnstalleerde versie niet bepalen: {0}" },
             { "dialogs.installation_cancelled_current", "Installatie geannuleerd, huidige versie van PririRex geïnstalleerd" },

@@ -22,6 +22,8 @@ namespace InstallerApp.Localization
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>
         {
             { "dialogs.cancelbutton", "Cancel" },
+            { "dialogs.cancel_confirmation.message", "Are you sure you want to cancel the installation? This will stop the current process." },
+            { "dialogs.cancel_confirmation.title", "Cancel Installation" },
             { "dialogs.closebutton", "Close" },
             { "dialogs.could_not_determine_version", "Could not determine installed version: {0}" },
             { "dialogs.installation_cancelled_current", "Installation cancelled, current version of PririRex installed" },

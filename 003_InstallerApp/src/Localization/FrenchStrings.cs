@@ -70,6 +70,8 @@ namespace InstallerApp.Localization
 
             // Dialog Messages
             { "dialogs.cancelbutton", "Cancel" },
+            { "dialogs.cancel_confirmation.message", "Voulez-vous vraiment annuler l'installation ? Le processus en cours sera arrêté." },
+            { "dialogs.cancel_confirmation.title", "Annuler l'installation" },
             { "dialogs.closebutton", "Close" },
             { "dialogs.could_not_determine_version", "Impossible de déterminer la version installée : {0}" },
             { "dialogs.installation_cancelled_current", "Installation annulée, version actuelle d'PririRex installée" },

@@ -68,6 +68,8 @@ namespace InstallerApp.Localization
 
             // Dialog Messages
             { "dialogs.cancelbutton", "Abbrechen" },
+            { "dialogs.cancel_confirmation.message", "Möchten Sie die Installation wirklich abbrechen? Der laufende Vorgang wird beendet." },
+            { "dialogs.cancel_confirmation.title", "Installation abbrechen" },
             { "dialogs.closebutton", "Schließen" },
             { "dialogs.could_not_determine_version", "Installierte Version konnte nicht ermittelt werden: {0}" },
             { "dialogs.installation_cancelled_current", "Installation abgebrochen, aktuelle Version von PririRex installiert" },

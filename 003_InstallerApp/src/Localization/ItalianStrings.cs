@@ -67,6 +67,8 @@ namespace InstallerApp.Localization
 
             // Dialog Messages
             { "dialogs.cancelbutton", "Cancel" },
+            { "dialogs.cancel_confirmation.message", "Vuoi davvero annullare l'installazione? Il processo in corso verrà interrotto." },
+            { "dialogs.cancel_confirmation.title", "Annulla installazione" },
             { "dialogs.closebutton", "Close" },
             { "dialogs.could_not_determine_version", "Impossibile determinare la versione installata: {0}" },
             { "dialogs.installation_cancelled_current", "Installazione annullata, versione corrente di PririRex installata" },

@@ -58,6 +58,8 @@ namespace InstallerApp.Localization
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>
         {
             { "dialogs.cancelbutton", "Cancel" }
+            , { "dialogs.cancel_confirmation.message", "Er du sikker på at du vil avbryte installasjonen? Den pågående prosessen stoppes." }
+            , { "dialogs.cancel_confirmation.title", "Avbryt installasjon" }
             , { "dialogs.closebutton", "Close" }
             , { "dialogs.could_not_determine_version", "Kunne ikke bestemme installert versjon: {0}" }
             , { "dialogs.installation_cancelled_current", "Installasjon avbrutt, nåværende versjon av PririRex installert" }
