@@ -108,7 +108,7 @@ namespace PririRex.Tests
             Ask(Server, Query(domain));
             Ask(Server, Query(domain));
             Assert.True(PanelStub.WaitFor(() => Seen("BLOCKED: " + domain)));
-            List<JToken> Alerts() => JArray.Parse(new WebClient().DownloadString("https://ast.prod-portal.example/_portal/alerts"))
+            List<JToken> Alerts() => JArray.Parse(SessionManagerTests.PortalGet("_portal/alerts"))
                 .Where(a => (string)a["domain"] == domain).ToList();
             PanelStub.WaitFor(() => Alerts().Count > 0);
             System.Threading.Thread.Sleep(1000);

@@ -2,7 +2,6 @@ using System;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
-using System.Net;
 using MibeNix.CommonLib;
 using Newtonsoft.Json.Linq;
 using Xunit;
@@ -35,7 +34,7 @@ namespace PririRex.Tests
 
         const string WebUi = "https://ast.prod-portal.example:88/";
 
-        static JObject WebUiRequests() => JObject.Parse(new WebClient().DownloadString("https://ast.prod-portal.example/_portal/webui"));
+        static JObject WebUiRequests() => JObject.Parse(SessionManagerTests.PortalGet("_portal/webui"));
 
         static string Send(string name, params string[] args) => PipeClient.SendFunctionToPipe(name, args, "PririRexPipe").Result;
 
@@ -49,7 +48,7 @@ namespace PririRex.Tests
                 Assert.Equal("YOUR_API_KEY", (string)seen["headers"]["X-api-key"]);
                 Assert.Contains("Load " + WebUi + ": 200", gui.Output);
 
-                string second = PanelStub.Run("PririRex.exe");
+                PanelStub.Run("PririRex.exe");
                 Assert.True(PanelStub.WaitFor(() => (int)WebUiRequests()["pages"] == (int)seen["pages"] + 1));   // ShowWindow reloads the page
                 Assert.EndsWith("PririRex is already running; its window was shown.", PanelStub.ReadLog("Pririrex.log").TrimEnd());
                 Assert.False(gui.Process.HasExited);
@@ -90,17 +89,12 @@ MibeNix.GUI.Classes.ExitApp.RestartApp();");
             var restart = Process.Start(new ProcessStartInfo("csharp", $"-r:{PanelStub.BuildDir}/PririRex.CommonLib.dll -r:{PanelStub.BuildDir}/PririRex.exe -r:System.Windows.Forms {script}") { UseShellExecute = false });
             restart.WaitForExit();
             Process started = null;
-            Assert.True(PanelStub.WaitFor(() => (started = Process.GetProcesses().FirstOrDefault(p => Cmdline(p).Contains("PririRex.exe\0/skipmutex"))) != null));
+            Assert.True(PanelStub.WaitFor(() => (started = Process.GetProcesses().FirstOrDefault(p => PanelStub.Cmdline(p).Contains("PririRex.exe\0/skipmutex"))) != null));
             Assert.True(PanelStub.WaitFor(() => Send("ShowWindow") == "ok"));
 
             Assert.Equal("ok", PipeClient.SendMessageToPipe("CLOSE_APP").Result);
-            Assert.True(PanelStub.WaitFor(() => Cmdline(started) == ""));   // not a child of this process: gone or a zombie
+            Assert.True(PanelStub.WaitFor(() => PanelStub.Cmdline(started) == ""));   // not a child of this process: gone or a zombie
             Assert.Equal("pipe_closed", Send("ShowWindow"));
-        }
-
-        static string Cmdline(Process p)
-        {
-            try { return File.ReadAllText($"/proc/{p.Id}/cmdline"); } catch { return ""; }
         }
     }
 }

@@ -94,6 +94,12 @@ namespace PririRex.Tests
                 return key?.GetValue("params") as string;
         }
 
+        /// <summary>A process's command line ("" once it has ended or is a zombie).</summary>
+        public static string Cmdline(Process p)
+        {
+            try { return File.ReadAllText($"/proc/{p.Id}/cmdline"); } catch { return ""; }
+        }
+
         public static string ReadLog(string name)
         {
             string path = Path.Combine(Temp, name);

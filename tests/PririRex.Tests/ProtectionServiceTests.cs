@@ -35,7 +35,7 @@ System.Console.Write(k.GetValue(""NameServer""));");
                 return key.GetSubKeyNames();
         }
 
-        static int DnsPid() => Process.GetProcesses().Where(p => { try { return File.ReadAllText($"/proc/{p.Id}/cmdline").Contains("pririrex.dns.exe"); } catch { return false; } })
+        static int DnsPid() => Process.GetProcesses().Where(p => PanelStub.Cmdline(p).Contains("pririrex.dns.exe"))
             .Select(p => p.Id).FirstOrDefault();
 
         [Fact]

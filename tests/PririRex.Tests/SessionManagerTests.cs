@@ -22,7 +22,7 @@ namespace PririRex.Tests
             User.UserDeviceLicenceInfo.DeviceID = "DEVICE-" + Guid.NewGuid().ToString("N");
         }
 
-        static string PortalGet(string path) => new WebClient().DownloadString(Portal + path);
+        internal static string PortalGet(string path) => new WebClient().DownloadString(Portal + path);
         static void Mode(string mode) => new WebClient().UploadString(Portal + "_portal/set", "{\"mode\":\"" + mode + "\"}");
         static string MailedCode(string identifier) => PortalGet("_portal/code?identifier=" + Uri.EscapeDataString(identifier));
         static (string status, string message, int code, JToken data) Parse(string reply)
