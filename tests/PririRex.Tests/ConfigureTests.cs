@@ -22,6 +22,7 @@ namespace PririRex.Tests
         public ConfigureTests()
         {
             PanelStub.Ensure();
+            Directory.CreateDirectory("/Temp");
             File.Delete(EmailFile);
             id = PanelStub.SeedDeviceId();
         }

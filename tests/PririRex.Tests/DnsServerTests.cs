@@ -46,6 +46,7 @@ namespace PririRex.Tests
         {
             Process.Start("pkill", "-f pririrex.dns.exe").WaitForExit();
             server?.WaitForExit();
+            foreach (string file in new[] { "crules.json", "bds.dat" }) File.Delete(Path.Combine(PririRexData.ASCommonDataFolder, file));
         }
 
         static byte[] Query(string name, ushort type = 1)

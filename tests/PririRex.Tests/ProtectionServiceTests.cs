@@ -29,10 +29,11 @@ System.Console.Write(k.GetValue(""NameServer""));");
             return value.Trim();
         }
 
+        /// <summary>The IP-enabled adapters the service points, as WMI lists them (their keys may not exist yet).</summary>
         static string[] Adapters()
         {
-            using (var key = Registry.LocalMachine.OpenSubKey(Interfaces))
-                return key.GetSubKeyNames();
+            using (var searcher = new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration WHERE IPEnabled=True"))
+                return searcher.Get().Cast<System.Management.ManagementObject>().Select(m => (string)m["SettingID"]).ToArray();
         }
 
         static int DnsPid() => Process.GetProcesses().Where(p => PanelStub.Cmdline(p).Contains("pririrex.dns.exe"))
@@ -44,13 +45,12 @@ System.Console.Write(k.GetValue(""NameServer""));");
             PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
             var sc = new ServiceController("PririRex.Service");
             ServiceSideTests.StopIfRunning(sc);   // the updater's rollback starts it
-            // The DNS server binds port 53 here, where the upstream stand-in of the DNS tests listens.
-            Process.Start("pkill", "-f UpstreamDns.exe").WaitForExit();
-            new System.Management.ManagementObjectSearcher("SELECT * FROM Win32_NetworkAdapterConfiguration").Get();
             foreach (string id in Adapters()) PanelStub.SetMachineValue($@"{Interfaces}\{id}", "NameServer", "10.1.1.1,10.1.1.2");
             string adapter = Adapters()[0];
             try
             {
+                // The DNS server binds port 53 here, where the upstream stand-in of the DNS tests listens.
+                Process.Start("pkill", "-f UpstreamDns.exe").WaitForExit();
                 sc.Start();
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
                 Assert.True(PanelStub.WaitFor(() => NameServer(adapter) == "127.0.0.1,10.1.1.1,10.1.1.2"), NameServer(adapter));
