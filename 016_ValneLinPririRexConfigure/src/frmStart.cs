@@ -396,8 +396,6 @@ namespace ValneLin.PririRex.Configure
                             Process p = new Process();
                             p.StartInfo.FileName = AppDomain.CurrentDomain.BaseDirectory + "pririrex.installer.exe";
                             p.Start();
-
-                            Application.Exit();
                         }
                         catch (Exception exception)
                         {
@@ -405,6 +403,8 @@ namespace ValneLin.PririRex.Configure
                             string message = this.loadedstrings[2];
                             MessageBox.Show(message, this.APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information);
                         }
+                        Application.Exit();
+                        return;
                     }
                     else
                     {

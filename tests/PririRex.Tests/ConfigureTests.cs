@@ -80,13 +80,35 @@ namespace PririRex.Tests
         }
 
         [Fact]
-        public void DeviceOfThisMachineSkipsToTheInstaller()
+        public void DeviceOfThisMachineSkipsToTheInstallerAndEnds()
         {
             ValneLin.PririRex.Common.webfunctions.httpWebRequest.getRESTApi(id, "register", "old@example.com");
-            Open();
-            Register("new@example.com");
+            string installs = PanelStub.ReadLog("stand-ins.log");
+            var program = new System.Threading.Thread(() =>   // as Program.Main runs it: it returns once the program ends
+            {
+                form = new frmStart();
+                using (var register = new Timer { Interval = 500 })
+                {
+                    register.Tick += (s, e) =>
+                    {
+                        register.Stop();
+                        Find<TextBox>(form, "TextBox2").Text = "new@example.com";
+                        Find<CheckBox>(form, "chkTos").Checked = Find<CheckBox>(form, "chkVerify").Checked = true;
+                        Find<Button>(form, "Button1").PerformClick();
+                    };
+                    register.Start();
+                    Messages.Clear();
+                    Act(() => Application.Run(form));
+                }
+            });
+            program.SetApartmentState(System.Threading.ApartmentState.STA);
+            program.Start();
+            bool ended = program.Join(20000);
+            if (!ended) program.Abort();
+            Assert.True(ended, "the program did not end");
             Assert.Equal(new[] { "DeviceID already attached to dashboard for this machine, skipping to final step." }, Messages.ToArray());
             Assert.Equal("old@example.com", (string)Device(id)["email"]);
+            Assert.True(PanelStub.WaitFor(() => PanelStub.ReadLog("stand-ins.log").Length > installs.Length), "installer not started");
         }
 
         [Fact]

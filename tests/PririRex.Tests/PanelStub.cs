@@ -17,10 +17,6 @@ namespace PririRex.Tests
         public static readonly string BuildDir = AppDomain.CurrentDomain.BaseDirectory;
         public static readonly string Temp = Environment.GetEnvironmentVariable("temp") ?? Path.GetTempPath();
 
-        // Every test runs the programs in this one process, where the responses that the programs
-        // leave open on error answers would otherwise use up the two connections per host.
-        static PanelStub() => ServicePointManager.DefaultConnectionLimit = 64;
-
         public static string Get(string path)
         {
             try { return new WebClient().DownloadString(Url + path); }

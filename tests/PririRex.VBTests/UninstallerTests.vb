@@ -53,7 +53,7 @@ Public Class UninstallerTests
     End Sub
 
     <Fact>
-    Public Sub ShortOrWrongCodesAreRefused()
+    Public Sub ShortOrWrongCodesAreRefusedAndTheMailedOneStillWorks()
         ReachCodeStep()
         Assert.Equal(0, EnterCode("1234"))
         Assert.Equal({strings(20)}, Messages.ToArray())
@@ -62,6 +62,10 @@ Public Class UninstallerTests
         Assert.Equal({strings(20)}, Messages.ToArray())
         Assert.True(CBool(DeviceInfo(id)("active")))
         Assert.True(Find(Of Panel)(form, "Panel3").Visible)
+
+        ' Refused answers give their connections back: the next calls are not kept waiting.
+        Assert.Equal(2, EnterCode(PanelStub.Get("_panel/outbox?device=" & id)))
+        Assert.False(CBool(DeviceInfo(id)("active")))
         form.Dispose()
     End Sub
 

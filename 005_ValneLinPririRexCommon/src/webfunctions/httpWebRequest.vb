@@ -173,10 +173,12 @@ Public Module httpWebRequest
 
             Dim sr As StreamReader = New StreamReader(resp.GetResponseStream())
             Dim responseString As String = sr.ReadToEnd()
+            resp.Close()
 
             Return responseString
 
         Catch ex As Exception
+            TryCast(ex, WebException)?.Response?.Close()
             If api_type.Contains("alert") Then
                 If ex.Message.Contains("403") Then
                     clog.Log_Err("Could not send alert, device ID not found in database.")
