@@ -2068,7 +2068,7 @@ namespace InstallerApp
 
             using (RegistryKey key = Registry.CurrentUser.OpenSubKey(@"SOFTWARE\Microsoft\Windows\CurrentVersion\Run", true))
             {
-                key?.SetValue("ValneLin PririRex", $"\"{targetPath}\" \\minimized");
+                key?.SetValue("ValneLin PririRex", $"\"{targetPath}\" /minimized");
             }
 
             return localization.GetInstallationString("results.registry_created");

@@ -385,7 +385,7 @@ namespace DnsBlockerServer
             }
 
             // Single * in the middle (e.g. www.tag*.love)
-            if (pattern.Contains("*") && !pattern.StartsWith("*") && !pattern.EndsWith("*") && !pattern.Contains("*."))
+            if (pattern.Contains("*") && !pattern.StartsWith("*") && !pattern.EndsWith("*"))
             {
                 string[] parts = pattern.Split('*');
                 if (parts.Length == 2)  // Make sure it's exactly one *

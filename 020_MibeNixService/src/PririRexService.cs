@@ -37,6 +37,7 @@ namespace MibeNix.Service
         protected override void OnStart(string[] args)
         {
             Handles.CreateHandles();
+            PendingOpsCleaner.RemovePririrexEntries();
             SaveAdapterDns();
             Dns.SetDNStoLocal();
             Dns.StartDNS(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "pririrex.dns.exe"));

@@ -24,7 +24,7 @@ namespace PririRex.Tests
         {
             Directory.CreateDirectory(PririRexData.ASCommonDataFolder);
             File.WriteAllText(Path.Combine(PanelStub.Temp, "rules.json"),
-                "{\"malware\":[\"bad.example\",\"*.ads.example\",\"*track\",\"a*b.example\",\"casino.*\",\"#.block.example\"]}");
+                "{\"malware\":[\"bad.example\",\"*.ads.example\",\"*track\",\"a*b.example\",\"casino.*\",\"#.block.example\",\"www.tag*.love\"]}");
             PanelStub.Run("RulesWriter.exe", "\"" + Path.Combine(PanelStub.Temp, "rules.json") + "\"");
             File.WriteAllText(Path.Combine(PririRexData.ASCommonDataFolder, "crules.json"),
                 "[{\"Type\":\"dns\",\"Status\":1,\"Value\":\"custom-on.example\"},{\"Type\":\"dns\",\"Status\":0,\"Value\":\"custom-off.example\"}]");
@@ -76,9 +76,9 @@ namespace PririRex.Tests
         public void EachRuleFormBlocksItsNamesAndNotTheirNeighbours()
         {
             Start();
-            foreach (string name in new[] { "bad.example", "x.ads.example", "webtrack", "a1b.example", "casino.com", "www.block.example", "custom-on.example" })
+            foreach (string name in new[] { "bad.example", "x.ads.example", "webtrack", "a1b.example", "casino.com", "www.block.example", "www.tagxyz.love", "custom-on.example" })
                 Assert.True(Address(Ask(Server, Query(name))) == "127.0.0.1", name + " was not blocked");
-            foreach (string name in new[] { "free.example", "ads.example.org", "trackme", "ab.example.org", "mycasino.com", "custom-off.example" })
+            foreach (string name in new[] { "free.example", "ads.example.org", "trackme", "ab.example.org", "mycasino.com", "www.tag.lovely", "tagxyz.love", "custom-off.example" })
                 Assert.True(Address(Ask(Server, Query(name))) != "127.0.0.1", name + " was blocked");
         }
 

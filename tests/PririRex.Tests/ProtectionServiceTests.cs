@@ -6,7 +6,6 @@ using System.Reflection;
 using System.ServiceProcess;
 using MibeNix.IPC;
 using MibeNix.Service;
-using Microsoft.Win32;
 using Xunit;
 
 namespace PririRex.Tests
@@ -15,19 +14,27 @@ namespace PririRex.Tests
     public class ProtectionServiceTests
     {
         const string Interfaces = @"SYSTEM\CurrentControlSet\Services\Tcpip\Parameters\Interfaces";
+        const string Session = @"SYSTEM\CurrentControlSet\Control\Session Manager";
 
-        /// <summary>Reads (or first sets) an adapter's name servers in a fresh process, as another program does.</summary>
-        static string NameServer(string id, string set = null)
+        /// <summary>Runs C# in a fresh process, which reads the registry as another program does, and returns what it printed.</summary>
+        static string Fresh(string code)
         {
-            string script = Path.Combine(PanelStub.Temp, "nameserver.csx");
-            File.WriteAllText(script, $@"var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""{Interfaces}\{id}"");
-{(set == null ? "" : $@"k.SetValue(""NameServer"", ""{set}""); k.Flush();")}
-System.Console.Write(k.GetValue(""NameServer""));");
+            string script = Path.Combine(PanelStub.Temp, "fresh.csx");
+            File.WriteAllText(script, code);
             var p = Process.Start(new ProcessStartInfo("csharp", script) { UseShellExecute = false, RedirectStandardOutput = true });
             string value = p.StandardOutput.ReadToEnd();
             p.WaitForExit();
             return value.Trim();
         }
+
+        /// <summary>Reads (or first sets) an adapter's name servers.</summary>
+        static string NameServer(string id, string set = null) =>
+            Fresh($@"var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""{Interfaces}\{id}"");
+{(set == null ? "" : $@"k.SetValue(""NameServer"", ""{set}""); k.Flush();")}
+System.Console.Write(k.GetValue(""NameServer""));");
+
+        static string PendingRenames() =>
+            Fresh($@"System.Console.Write(string.Join(""|"", (string[])Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@""{Session}"").GetValue(""PendingFileRenameOperations"")));");
 
         /// <summary>The IP-enabled adapters the service points, as WMI lists them (their keys may not exist yet).</summary>
         static string[] Adapters()
@@ -40,8 +47,9 @@ System.Console.Write(k.GetValue(""NameServer""));");
             .Select(p => p.Id).FirstOrDefault();
 
         [Fact]
-        public void StartPointsDnsHereRespawnsWatchesAndStopRestores()
+        public void StartDropsPririrexRenamesPointsDnsHereRespawnsWatchesAndStopRestores()
         {
+            PanelStub.SetMachineValue(Session, "PendingFileRenameOperations", new[] { @"\??\C:\a.tmp", @"\??\C:\a2.tmp", @"\??\C:\Pririrex\x.dll", @"\??\C:\Pririrex\y.dll" });
             PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
             var sc = new ServiceController("PririRex.Service");
             ServiceSideTests.StopIfRunning(sc);   // the updater's rollback starts it
@@ -53,6 +61,7 @@ System.Console.Write(k.GetValue(""NameServer""));");
                 Process.Start("pkill", "-f UpstreamDns.exe").WaitForExit();
                 sc.Start();
                 sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                Assert.True(PanelStub.WaitFor(() => PendingRenames() == @"\??\C:\a.tmp|\??\C:\a2.tmp"), PendingRenames());
                 Assert.True(PanelStub.WaitFor(() => NameServer(adapter) == "127.0.0.1,10.1.1.1,10.1.1.2"), NameServer(adapter));
                 Assert.True(PanelStub.WaitFor(() => DnsPid() != 0), "pririrex.dns.exe not started");
 
@@ -66,6 +75,7 @@ System.Console.Write(k.GetValue(""NameServer""));");
             finally
             {
                 ServiceSideTests.StopIfRunning(sc);
+                Fresh($@"var k = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(@""{Session}""); k.DeleteValue(""PendingFileRenameOperations"", false); k.Flush();");
                 string zone = Path.Combine(PanelStub.BuildDir, "..", "tests", "data", "zone.txt");
                 Process.Start(new ProcessStartInfo("sh", $"-c \"exec mono '{PanelStub.BuildDir}UpstreamDns.exe' 10.53.0.1 '{zone}' >> '{PanelStub.Temp}/UpstreamDns.log' 2>&1\"") { UseShellExecute = false });
             }
@@ -116,15 +126,8 @@ System.Console.Write(k.GetValue(""NameServer""));");
         }
 
         [Fact]
-        public void PendingRenamesNamingPririrexAreDropped()
+        public void BlockDomainsGivesAHostsLineEach()
         {
-            const string session = @"SYSTEM\CurrentControlSet\Control\Session Manager";
-            using (var key = Registry.LocalMachine.CreateSubKey(session))
-                key.SetValue("PendingFileRenameOperations", new[] { @"\??\C:\a.tmp", @"\??\C:\a2.tmp", @"\??\C:\Pririrex\x.dll", @"\??\C:\Pririrex\y.dll", @"\??\C:\b.tmp", @"\??\C:\c.tmp" }, RegistryValueKind.MultiString);
-            PendingOpsCleaner.RemovePririrexEntries();
-            using (var key = Registry.LocalMachine.OpenSubKey(session))
-                Assert.Equal(new[] { @"\??\C:\a.tmp", @"\??\C:\a2.tmp", @"\??\C:\b.tmp", @"\??\C:\c.tmp" }, (string[])key.GetValue("PendingFileRenameOperations"));
-
             var block = typeof(PririRexService).Assembly.GetType("MibeNix.Service.Dns").GetMethod("BlockDomains");
             Assert.Equal("127.0.0.1 a.example" + Environment.NewLine + "127.0.0.1 b.example" + Environment.NewLine, block.Invoke(null, new object[] { "a.example;b.example" }));
         }
