@@ -36,12 +36,17 @@ namespace PririRex.Tests
             return form;
         }
 
-        void Register(string email, bool tos = true, bool verify = true)
+        void Fill(string email, bool tos = true, bool verify = true)
         {
-            Messages.Clear();
             Find<TextBox>(form, "TextBox2").Text = email;
             Find<CheckBox>(form, "chkTos").Checked = tos;
             Find<CheckBox>(form, "chkVerify").Checked = verify;
+        }
+
+        void Register(string email, bool tos = true, bool verify = true)
+        {
+            Messages.Clear();
+            Fill(email, tos, verify);
             Click(form, "Button1");
         }
 
@@ -92,9 +97,8 @@ namespace PririRex.Tests
                     register.Tick += (s, e) =>
                     {
                         register.Stop();
-                        Find<TextBox>(form, "TextBox2").Text = "new@example.com";
-                        Find<CheckBox>(form, "chkTos").Checked = Find<CheckBox>(form, "chkVerify").Checked = true;
-                        Find<Button>(form, "Button1").PerformClick();
+                        Fill("new@example.com");
+                        Find<Button>(form, "Button1").PerformClick();   // not Click: its DoEvents would take the quit message
                     };
                     register.Start();
                     Messages.Clear();

@@ -53,8 +53,9 @@ System.Console.Write(k.GetValue(""NameServer""));");
             PanelStub.SetMachineValue(@"SYSTEM\CurrentControlSet\Services\PririRex.Service", "ImagePath", "\"" + Path.Combine(PanelStub.BuildDir, "PririRex.Service.exe") + "\"");
             var sc = new ServiceController("PririRex.Service");
             ServiceSideTests.StopIfRunning(sc);   // the updater's rollback starts it
-            foreach (string id in Adapters()) PanelStub.SetMachineValue($@"{Interfaces}\{id}", "NameServer", "10.1.1.1,10.1.1.2");
-            string adapter = Adapters()[0];
+            string[] adapters = Adapters();
+            foreach (string id in adapters) PanelStub.SetMachineValue($@"{Interfaces}\{id}", "NameServer", "10.1.1.1,10.1.1.2");
+            string adapter = adapters[0];
             try
             {
                 // The DNS server binds port 53 here, where the upstream stand-in of the DNS tests listens.
