@@ -23,7 +23,8 @@ setup() {
   grep -q "$hosts" /etc/hosts || echo "127.0.0.1 $hosts" >> /etc/hosts
 }
 
-panel() {   # the web panel stand-in on port 80, started once
+panel() {   # the web panel stand-in on port 80, started once, behind the portal stand-in's HTTPS
+  portal
   curl -s -o /dev/null http://panel-backup.example/api/v1/version ||
     { nohup mono build/PanelServer.exe >> "$TEMP/PanelServer.log" 2>&1 &
       for _ in $(seq 50); do curl -s -o /dev/null http://panel-backup.example/api/v1/version && break; sleep 0.2; done; }
@@ -31,10 +32,10 @@ panel() {   # the web panel stand-in on port 80, started once
 
 portal() {   # the portal API stand-in on 443, with a certificate made here and trusted by Mono
   local dir=/etc/pririrex-portal
-  if [ ! -f $dir/portal.pfx ]; then
-    mkdir -p $dir
+  if ! openssl x509 -in $dir/portal.crt -noout -ext subjectAltName 2>/dev/null | grep -q download.example; then
+    mkdir -p $dir && pkill -f build/PortalServer.exe || true
     openssl req -x509 -newkey rsa:2048 -nodes -keyout $dir/portal.key -out $dir/portal.crt -days 365 \
-      -subj "/CN=ast.prod-portal.example" -addext "subjectAltName=DNS:ast.prod-portal.example" 2>/dev/null
+      -subj "/CN=ast.prod-portal.example" -addext "subjectAltName=DNS:ast.prod-portal.example,DNS:panel-backup.example,DNS:panel-testing.example,DNS:download.example" 2>/dev/null
     openssl pkcs12 -export -in $dir/portal.crt -inkey $dir/portal.key -out $dir/portal.pfx -passout pass: \
       -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1
     cp $dir/portal.crt /usr/local/share/ca-certificates/pririrex-portal.crt

@@ -797,10 +797,10 @@ namespace InstallerApp
         }
 
         /// <summary>
-        /// Undoes a failed or cancelled install. For an upgrade it first copies the backup back
-        /// over the install folder and restarts the service, then undoes the recorded steps newest
-        /// first. A failed restore ends the process with code 6 in both GUI and silent mode, since
-        /// ExitWithCode always calls Environment.Exit.
+        /// Undoes a failed or cancelled install. For an upgrade it copies the backup back over the
+        /// install folder, which replaces the recorded steps, and restarts the service; otherwise
+        /// it undoes the recorded steps newest first. A failed restore ends the process with code 6
+        /// in both GUI and silent mode, since ExitWithCode always calls Environment.Exit.
         /// </summary>
         private async Task Rollback()
         {
@@ -824,6 +824,10 @@ namespace InstallerApp
 
                         UpdateStatus(localization.GetInstallationString("status.backup_restored"));
                         LogInfo("Backup restored successfully");
+                        // The restored installation takes the place of every recorded step, whose
+                        // undo would delete its files, service, shortcuts, registry entries and
+                        // the backup again.
+                        completedSteps.Clear();
                     }
                     catch (Exception ex)
                     {
@@ -953,6 +957,8 @@ namespace InstallerApp
 
                         // Nastavení příznaku pro upgrade 
                         isUpgrading = true;
+                        // The restore target, also when the upgrade stops before the folder step.
+                        installedPath = dirpath;
 
                         // isUpgrading is set before the backup, so any later failure makes
                         // Rollback take the restore path. If the backup itself fails, its folder
@@ -971,7 +977,7 @@ namespace InstallerApp
                             ShowCloseButton();
                             LogError("Failed to stop service during upgrade");
                             StopInstallation(localization.GetErrorString("service_stop_failed"));
-                            ServiceUtil.ManageService(PririRexData.ServiceName, ServiceUtil.ServiceAction.Start, null);
+                            await ServiceUtil.ManageService(PririRexData.ServiceName, ServiceUtil.ServiceAction.Start, null);
                             if (silentMode)
                             {
                                 ExitWithCode(EXIT_SERVICE_ERROR);
@@ -1017,7 +1023,9 @@ namespace InstallerApp
                 catch (Exception ex)
                 {
                     // Reached when the version file cannot be read or parsed. The step still
-                    // succeeds, so installation goes on as for a fresh install.
+                    // succeeds, so installation goes on as for a fresh install. A failed backup
+                    // or delete of an upgrade fails the step, which restores the backup.
+                    if (isUpgrading) throw;
                     LogError($"Could not determine version: {ex.Message}");
                     return localization.GetDialogString("could_not_determine_version", ex.Message);
                 }
@@ -1035,7 +1043,7 @@ namespace InstallerApp
         /// <summary>
         /// The Tag tells Cancel from Close. Confirming a cancel only sets the flag; the loop stops
         /// after the step in progress and rolls back. With no step recorded yet there is nothing to
-        /// undo, so the app shuts down at once.
+        /// undo, so the app shuts down at once, unless an upgrade's backup has begun.
         /// </summary>
         private void ActionButton_Click(object sender, RoutedEventArgs e)
         {
@@ -1053,7 +1061,9 @@ namespace InstallerApp
                     LogInfo("Installation cancelled by user");
                     shouldStopInstallation = true;
 
-                    if (completedSteps.Count == 0)
+                    // An upgrade may be backing up or deleting the old files: the loop then stops
+                    // and restores the backup.
+                    if (completedSteps.Count == 0 && !isUpgrading)
                     {
                         Application.Current.Shutdown();
                     }
@@ -1165,16 +1175,13 @@ namespace InstallerApp
                                 throw new TimeoutException(localization.GetErrorString("backup_timeout"));
                             }
 
-                            // Exit code 4 is let through as well as 0; any other non-zero code
-                            // fails the backup.
+                            // Any non-zero code fails the backup; 4 is xcopy's initialization
+                            // error, such as too little disk space.
                             if (process.ExitCode != 0)
                             {
                                 string stdout = process.StandardOutput.ReadToEnd();
                                 string stderr = process.StandardError.ReadToEnd();
-                                if (process.ExitCode != 4)
-                                {
-                                    throw new Exception(localization.GetErrorString("backup_failed_exit_code", process.ExitCode));
-                                }
+                                throw new Exception(localization.GetErrorString("backup_failed_exit_code", process.ExitCode));
                             }
                         }
                     });

@@ -16,7 +16,13 @@ Public Class Service1
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
             If CheckConection() = True Then
-                CheckUpdates()
+                ' The check runs beside OnStart, which must return within the service start
+                ' timeout; the service stops when the check ends.
+                Threading.Tasks.Task.Run(Sub()
+                                             CheckUpdates()
+                                             Me.Stop()
+                                         End Sub)
+                Return
             Else
 
                 chktimer.Enabled = True
@@ -39,6 +45,7 @@ Public Class Service1
             chktimer.Stop()
             CheckUpdates()
             chktimer.Enabled = False
+            Me.Stop()
         End If
     End Sub
 
@@ -85,6 +92,7 @@ Public Class Service1
 
                     Dim updateProc As Process = Process.Start("msiexec.exe", "/i """ & FilePath & """ /passive")
                     updateProc.WaitForExit()
+                    If updateProc.ExitCode <> 0 Then Throw New Exception("msiexec.exe exited with code " & updateProc.ExitCode)
                     Common.logfunctions.clog.Update_Log("DalroRia PririRex Update Success")
 
                     Me.Stop()

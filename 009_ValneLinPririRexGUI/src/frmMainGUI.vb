@@ -221,9 +221,8 @@ Public Class frmMainGUI
     Private Sub RefreshProtection()
         Try
             clog.Log_Write("Client forced a refresh to API endpoint.")
-            ' Process.Start returns without waiting, so the reload below may still read data from
-            ' before the refresh tool finishes.
-            Process.Start(IO.Path.Combine(Application.StartupPath, "pririrex.refresh.exe"))
+            ' The reload below waits for the refresh tool, so it reads the refreshed data.
+            Process.Start(IO.Path.Combine(Application.StartupPath, "pririrex.refresh.exe")).WaitForExit()
             ParseEverything()
         Catch ex As Exception
             clog.Log_Write("Failed to Refresh")

@@ -60,9 +60,11 @@ Public Class frmAlert
                     notificationcount = 0
                 End If
                 Key.SetValue("Notify", notificationcount + 1)
+                Key.Close()
             Else
                 AlertSender.RunWorkerAsync()
             End If
+            softwareKey.Close()
         Catch ex As Exception
             AlertSender.RunWorkerAsync()
         End Try

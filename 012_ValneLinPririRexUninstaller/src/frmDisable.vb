@@ -88,8 +88,9 @@ Public Class frmDisable
 		btnClose.Text = close
 		btnCancelJobs.Text = cancel
 
+		buninstall = True
 		For Each item In cmds
-			If item = "--disable-only" Then buninstall = False Else buninstall = True
+			If item = "--disable-only" Then buninstall = False
 		Next
 
 		If buninstall = True Then
@@ -124,10 +125,10 @@ Public Class frmDisable
 
 		' The base font is set first because the bold and regular selection fonts are built from
 		' it.
-		RichTextBox1.Font = New Font("Segoe-UI", 13, FontStyle.Regular)
-		RichTextBox2.Font = New Font("Segoe-UI", 13, FontStyle.Regular)
-		RichTextBox3.Font = New Font("Segoe-UI", 13, FontStyle.Regular)
-		RichTextBox4.Font = New Font("Segoe-UI", 13, FontStyle.Regular)
+		RichTextBox1.Font = New Font("Segoe UI", 13, FontStyle.Regular)
+		RichTextBox2.Font = New Font("Segoe UI", 13, FontStyle.Regular)
+		RichTextBox3.Font = New Font("Segoe UI", 13, FontStyle.Regular)
+		RichTextBox4.Font = New Font("Segoe UI", 13, FontStyle.Regular)
 
         ' Split warning to add bold
         Dim warningSplit() As String = Split(warning, ".")

@@ -23,9 +23,9 @@ namespace ValneLin.PririRex.Updater
 
             if (sc.Status.Equals(ServiceControllerStatus.StopPending))
             {
-                // Waits only once; if the service is still stopping after five seconds, the check
-                // below fails and no start happens.
-                Thread.Sleep(5000);
+                // Waits until the service has stopped, however long that takes, so the start
+                // below happens.
+                sc.WaitForStatus(ServiceControllerStatus.Stopped);
                 sc.Refresh();
             }
 

@@ -31,9 +31,9 @@ namespace MibeNix.GUI
         }
         public static void showWindow()
         {
-            // The window is restored from minimized even when pop-ups are disabled. The flag below
-            // only controls whether it is brought to the front.
-            Program.FrmN.WindowState = FormWindowState.Normal;
+            // The window is restored from minimized even when pop-ups are disabled; with them
+            // enabled, the branch below restores it and brings it to the front.
+            if (InitializedForms.disablePopups) Program.FrmN.WindowState = FormWindowState.Normal;
             if (!InitializedForms.disablePopups)
             {
                 if (Program.FrmN.WindowState == FormWindowState.Minimized)

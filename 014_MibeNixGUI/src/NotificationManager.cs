@@ -418,6 +418,8 @@ namespace MibeNix.GUI
         /// </summary>
         private void CloseAllInternal()
         {
+            // Emptied first, so closing the windows does not let queued items take their place.
+            notificationQueue.Clear();
             // Iterates over a copy because closing a window raises NotificationClosed, which
             // removes it from activeNotifications during the loop.
             foreach (var notification in activeNotifications.ToList())
@@ -430,8 +432,6 @@ namespace MibeNix.GUI
             }
 
             activeNotifications.Clear();
-            // Emptied as well, so closing the windows does not let queued items take their place.
-            notificationQueue.Clear();
         }
 
         /// <summary>
@@ -445,10 +445,10 @@ namespace MibeNix.GUI
                 // dispatcher stops.
                 CloseAll();
 
-                if (wpfDispatcher != null && isInitialized)
+                // Only the manager's own WPF thread is stopped; a host WPF application's dispatcher
+                // (wpfThread is then null) is left running.
+                if (wpfDispatcher != null && isInitialized && wpfThread != null)
                 {
-                    // With a host WPF application, this shuts down the host's own dispatcher, not
-                    // a dedicated thread.
                     wpfDispatcher.InvokeShutdown();
                 }
             }

@@ -50,7 +50,8 @@ namespace ValneLin.PririRex.Configure
             else
             {
                 Common.logfunctions.clog.Log_Write("No internet connection, configure tool closing.");
-                Application.Exit();
+                // The message loop has not started yet, so Application.Exit would not end it.
+                Environment.Exit(0);
             }
         }
 
@@ -65,7 +66,7 @@ namespace ValneLin.PririRex.Configure
         {
             try
             {
-                X509Store my = new X509Store("MY", StoreLocation.LocalMachine);
+                using X509Store my = new X509Store("MY", StoreLocation.LocalMachine);
                 my.Open(OpenFlags.OpenExistingOnly);
 
                 X509Certificate2Collection certColl = my.Certificates;
@@ -140,8 +141,9 @@ namespace ValneLin.PririRex.Configure
                 if (SID == "S-1-5")
                 {
                     SID = "";
-                    ManagementObjectSearcher objectSearcher = new ManagementObjectSearcher("root\\CIMV2", "SELECT * FROM Win32_UserAccount");
-                    foreach (ManagementObject objectItem in objectSearcher.Get())
+                    using ManagementObjectSearcher objectSearcher = new ManagementObjectSearcher("root\\CIMV2", "SELECT * FROM Win32_UserAccount");
+                    using ManagementObjectCollection accounts = objectSearcher.Get();
+                    foreach (ManagementObject objectItem in accounts)
                     {
                         SID = objectItem["SID"].ToString();
                         SID = SID.Substring(0, SID.LastIndexOf('-'));
@@ -245,9 +247,9 @@ namespace ValneLin.PririRex.Configure
                             try
                             {
                                 JObject json = JObject.Parse(p9response);
-                                // A missing "account_tag" key throws here, and the catch below
-                                // logs it.
-                                email = json["account_tag"].ToString();
+                                // A missing or null "account_tag" gives null, which is logged
+                                // below.
+                                email = (string)json["account_tag"];
                                 if (email == null)
                                 {
                                     Common.logfunctions.clog.Log_Write("account_tag for device_id '" + p9id + "' is empty. Register will fail.");
@@ -306,12 +308,12 @@ namespace ValneLin.PririRex.Configure
         {
             try
             {
-                // Reads %WINDIR%\Temp\email.txt. The whole file content is returned, including any
+                // Reads %WINDIR%\Temp\email.txt. The file content is returned trimmed, without a
                 // trailing newline.
                 string path = Environment.GetFolderPath(Environment.SpecialFolder.Windows) + "\\Temp\\email.txt";
                 if (File.Exists(path))
                 {
-                    return File.ReadAllText(path);
+                    return File.ReadAllText(path).Trim();
                 }
                 else
                 {

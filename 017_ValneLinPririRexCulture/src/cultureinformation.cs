@@ -384,7 +384,7 @@ namespace ValneLin.PririRex.Culture
                 "Ik weet het niet zeker en ik wil dit verifiëren met mijn ValneLin ITer.",
                 "Sluiten",
                 "U dient dit venster niet te sluiten wanneer de huidige uitschakel taak actief is, in plaats daarvan zullen we het venster minimaliseren.",
-                "U dient dit venster niet te sluiten wanneer de huidige uitschakel taak actief is, in plaats daarvan zullen we het venster minimaliseren."
+                "U dient dit venster niet te sluiten wanneer de huidige deïnstallatie taak actief is, in plaats daarvan zullen we het venster minimaliseren."
             };
         }
 
@@ -470,7 +470,7 @@ namespace ValneLin.PririRex.Culture
                 "Je ne suis pas sûr, vérifiez auprès de mon technicien ValneLin",
                 "Fermer",
                 "Vous ne devez pas fermer cette fenêtre lorsque la tâche de désactivation actuelle est active, nous réduirons la fenêtre à la place.",
-                "Vous ne devez pas fermer cette fenêtre lorsque la tâche de désactivation actuelle est active, nous réduirons la fenêtre à la place."
+                "Vous ne devez pas fermer cette fenêtre lorsque la tâche de désinstallation actuelle est active, nous réduirons la fenêtre à la place."
             };
         }
 
@@ -482,6 +482,7 @@ namespace ValneLin.PririRex.Culture
             #region Default Language String Array Builder
             //Success & Error Strings
             string ConfigSuccess = "Ihr Gerät wurde korrekt registriert. Die PririRex-Protokolle wurden aktiviert. Das Konfigurationstool wird nun geschlossen.";
+            string ConfigFail = "Es wurde ein Registrierungsfehler zurückgegeben.";
             string ConfigLbl0 = "Registrieren Sie das Gerät";
             string ConfigInstallFail = "Fehler beim Versuch, das Installationsprogramm auszuführen, bitte manuell ausführen.";
             string ConfigLbl1 = "Registrieren Sie das Gerät";
@@ -521,7 +522,7 @@ namespace ValneLin.PririRex.Culture
             return new string[]
             {
                 ConfigSuccess,
-                ConfigLbl0,
+                ConfigFail,
                 ConfigInstallFail,
                 ConfigLbl1,
                 DisableLbl0,
@@ -556,7 +557,7 @@ namespace ValneLin.PririRex.Culture
                 "Ich bin mir nicht sicher und möchte dies mit meinem ValneLin-Techniker abklären.",
                 "Schliessen",
                 "Sie sollten dieses Fenster nicht schließen, wenn der aktuelle Deaktivierungsvorgang aktiv ist; stattdessen werden wir das Fenster minimieren.",
-                "Sie sollten dieses Fenster nicht schließen, wenn der aktuelle Deaktivierungsvorgang aktiv ist; stattdessen werden wir das Fenster minimieren."
+                "Sie sollten dieses Fenster nicht schließen, wenn der aktuelle Deinstallationsvorgang aktiv ist; stattdessen werden wir das Fenster minimieren."
             };
         }
 

@@ -21,8 +21,10 @@ namespace ValneLin.PririRex.DebugTests
 
             // Sysnative maps to the real System32 only when a 32-bit process runs on 64-bit
             // Windows, so wuaueng.dll is read from the 64-bit folder rather than the redirected
-            // one.
-            System.Diagnostics.FileVersionInfo fvi = System.Diagnostics.FileVersionInfo.GetVersionInfo(Environment.GetEnvironmentVariable("windir") + @"\Sysnative\wuaueng.dll");
+            // one. A 64-bit process, or 32-bit Windows, has no Sysnative and reads System32.
+            string wuaueng = Environment.GetEnvironmentVariable("windir") + @"\Sysnative\wuaueng.dll";
+            if (!System.IO.File.Exists(wuaueng)) wuaueng = Environment.GetEnvironmentVariable("windir") + @"\System32\wuaueng.dll";
+            System.Diagnostics.FileVersionInfo fvi = System.Diagnostics.FileVersionInfo.GetVersionInfo(wuaueng);
             string WinUpdateVersion = fvi.FileVersion.ToString();
 
             string DeviceID = cDeviceID.ReadDeviceID();
@@ -81,11 +83,12 @@ namespace ValneLin.PririRex.DebugTests
         }
         private static string GetProcessor()
         {
-            System.Management.ManagementObjectSearcher objSearcher = new System.Management.ManagementObjectSearcher("root\\CIMV2", "SELECT * FROM Win32_Processor");
+            using System.Management.ManagementObjectSearcher objSearcher = new System.Management.ManagementObjectSearcher("root\\CIMV2", "SELECT * FROM Win32_Processor");
+            using System.Management.ManagementObjectCollection results = objSearcher.Get();
 
             // Only the first processor is reported; with no results the loop is skipped and
             // NOT_FOUND is returned.
-            foreach (System.Management.ManagementObject item in objSearcher.Get())
+            foreach (System.Management.ManagementObject item in results)
             {
                 return item["Name"].ToString();
             }

@@ -727,7 +727,11 @@ namespace DnsBlockerServer
 
 
                     await upstreamClient.SendAsync(query, query.Length, new IPEndPoint(UPSTREAM_DNS, DNS_PORT));
-                    var result = await upstreamClient.ReceiveAsync();
+                    // ReceiveAsync ignores ReceiveTimeout, so the wait is bounded here; closing
+                    // the client ends the pending receive.
+                    var receive = upstreamClient.ReceiveAsync();
+                    if (await Task.WhenAny(receive, Task.Delay(upstreamClient.Client.ReceiveTimeout)) != receive) return null;
+                    var result = await receive;
                     return result.Buffer;
                 }
             }

@@ -241,12 +241,13 @@ namespace MibeNix.Service
         {
             lock (_dnsLock)
             {
-                // The process is killed, then unsubscribed, then disposed. OnDnsExited can still
-                // run during Kill and handles _dnsProc already being null.
+                // A pending respawn is cancelled. The process is unsubscribed before it is killed,
+                // so its exit schedules no respawn, then disposed.
+                _dnsRespawnCts?.Cancel();
                 if (_dnsProc == null) return;
 
-                try { if (!_dnsProc.HasExited) _dnsProc.Kill(); } catch { }
                 try { _dnsProc.Exited -= OnDnsExited; } catch { }
+                try { if (!_dnsProc.HasExited) _dnsProc.Kill(); } catch { }
                 try { _dnsProc.Dispose(); } catch { }
 
                 _dnsProc = null;
@@ -292,6 +293,7 @@ namespace MibeNix.Service
         public static void ScheduleDnsRespawn(bool selfReload = false)
         {
             TimeSpan delay;
+            CancellationToken token;
             var now = DateTime.UtcNow;
 
             lock (_dnsLock)
@@ -346,21 +348,21 @@ namespace MibeNix.Service
                 _dnsRespawnCts?.Cancel();
                 _dnsRespawnCts?.Dispose();
                 _dnsRespawnCts = new CancellationTokenSource();
+                token = _dnsRespawnCts.Token;
             }
 
-            // The lambda reads the _dnsRespawnCts field, not a local copy. A later schedule may
-            // replace it before the delay begins.
+            // The lambda keeps this schedule's token, so a later schedule or a stop cancels it.
             _ = Task.Run(async () =>
             {
                 try
                 {
                     if (delay > TimeSpan.Zero)
-                        await Task.Delay(delay, _dnsRespawnCts.Token).ConfigureAwait(false);
+                        await Task.Delay(delay, token).ConfigureAwait(false);
 
                     lock (_dnsLock)
                     {
                         // Service might have asked DNS to stop while we waited
-                        if (_dnsRespawnDisabled) return;
+                        if (_dnsRespawnDisabled || token.IsCancellationRequested) return;
                         // If the gate was pushed later while this task waited, it exits and leaves
                         // the respawn to the schedule that moved it.
                         if (DateTime.UtcNow < _dnsNextAllowedRespawnUtc) return; // moved again by someone else

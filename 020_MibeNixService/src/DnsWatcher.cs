@@ -198,9 +198,14 @@ namespace MibeNix.Service
             }
         }
 
+        /// <summary>
+        /// True when every changed adapter still in the snapshot lists loopback (and there is at
+        /// least one); one without it needs the fix.
+        /// </summary>
         private static bool ContainsLocalDnsFor(Dictionary<string, string> snapshot, IEnumerable<string> guids)
         {
             if (snapshot == null) return false;
+            bool any = false;
 
             foreach (var g in guids)
             {
@@ -214,10 +219,11 @@ namespace MibeNix.Service
                 var ns = parts.Length > 0 ? parts[0] : string.Empty;
                 var dhcp = parts.Length > 1 ? parts[1] : string.Empty;
 
-                if (StringListHasIp(ns, "127.0.0.1") || StringListHasIp(dhcp, "127.0.0.1"))
-                    return true;
+                if (!StringListHasIp(ns, "127.0.0.1") && !StringListHasIp(dhcp, "127.0.0.1"))
+                    return false;
+                any = true;
             }
-            return false;
+            return any;
         }
 
         private static bool StringListHasIp(string list, string ip)

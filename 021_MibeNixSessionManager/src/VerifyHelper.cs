@@ -123,7 +123,7 @@ namespace MibeNix.SessionManager
             LogFunctions.Log("DEBUG", "Verify SendCodeReset Response from Server", ConsoleColor.White);
             LogFunctions.Log("DEBUG", responseString, ConsoleColor.White);
             
-            var ResponseInfo = new User.ServerResponse();
+            User.ServerResponse ResponseInfo = null;   // an empty reply stays null: an unexpected error
             if (!string.IsNullOrEmpty(responseString))
                 ResponseInfo = Newtonsoft.Json.JsonConvert.DeserializeObject<ServerResponse>(responseString);
 
@@ -167,7 +167,7 @@ namespace MibeNix.SessionManager
             LogFunctions.Log("DEBUG", "Verify SendCodeDevice Response from Server", ConsoleColor.White);
             LogFunctions.Log("DEBUG", responseString, ConsoleColor.White);
             
-            var ResponseInfo = new User.ServerResponse();
+            User.ServerResponse ResponseInfo = null;   // an empty reply stays null: an unexpected error
             if (!string.IsNullOrEmpty(responseString))
                 ResponseInfo = Newtonsoft.Json.JsonConvert.DeserializeObject<ServerResponse>(responseString);
 
@@ -461,7 +461,7 @@ namespace MibeNix.SessionManager
             LogFunctions.Log("INFO", "Verify Reset Response from Server", ConsoleColor.White);
             LogFunctions.Log("INFO", responseString, ConsoleColor.White);
             
-            var ResponseInfo = new User.ServerResponse();
+            User.ServerResponse ResponseInfo = null;   // an empty reply stays null: an unexpected error
             Console.WriteLine(responseString);
             if (!string.IsNullOrEmpty(responseString))
                 ResponseInfo = Newtonsoft.Json.JsonConvert.DeserializeObject<ServerResponse>(responseString);

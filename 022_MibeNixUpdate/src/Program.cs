@@ -91,8 +91,8 @@ namespace MibeNix.Update
                     using (var sc = new ServiceController(s))
                     {
                         var status = sc.Status;
-                        // A running or starting service is stopped first so Start does not throw
-                        // on a service already running.
+                        // A running or starting service is stopped first, and a stopping one is
+                        // waited for, so Start does not throw on a service not yet stopped.
                         if (status != ServiceControllerStatus.Stopped && status != ServiceControllerStatus.StopPending)
                         {
                             Logger.debug("Stopping the service...");
@@ -100,6 +100,7 @@ namespace MibeNix.Update
                             sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30));
                         }
 
+                        sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30));
                         Logger.debug("Starting the service...");
                         sc.Start();
                         sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30));

@@ -26,16 +26,12 @@ namespace ValneLin.PririRex.CmdConfigure
             // Take in any arguments and see if they wish to override
             foreach(string arg in args)
             {
-                // The last argument decides, since any later argument without "bypass" resets the
-                // flag. Contains also matches longer words that include "bypass".
+                // Any argument with "bypass" sets the flag, wherever it stands. Contains also
+                // matches longer words that include "bypass".
                 if(arg.Contains("bypass"))
                 {
                     bypass = true;
 
-                }
-                else
-                {
-                    bypass = false;
                 }
 
             }
@@ -75,10 +71,9 @@ namespace ValneLin.PririRex.CmdConfigure
 
                 if (File.Exists(fullPath))
                 {
-                    // The whole file is returned untrimmed, so a trailing newline stays in the
-                    // address. An empty file gives an empty string, not null, and registration
-                    // still runs.
-                    return File.ReadAllText(fullPath);
+                    // Trimmed, so a trailing newline does not stay in the address. An empty file
+                    // gives an empty string, not null, and registration still runs.
+                    return File.ReadAllText(fullPath).Trim();
                 }
                 else
                 {

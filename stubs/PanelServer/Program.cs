@@ -5,6 +5,8 @@
 // Run-time settings (the version it announces, the MSI file it serves, P9 account tags) are given
 // through /_panel/set; /_panel/outbox shows the code it e-mailed a device, /_panel/whitelist
 // stands for an agent whitelisting an application, and /_panel/quit ends it.
+// The API and the download are answered over HTTPS only: the portal stand-in ends the TLS of the
+// panel's host names and passes their requests on here (X-Forwarded-Proto: https).
 using System;
 using System.Collections.Generic;
 using System.Collections.Specialized;
@@ -79,6 +81,11 @@ namespace PanelServer
             {
                 Reply(ctx, 200, "{}");
                 Environment.Exit(0);
+            }
+            if (!path.StartsWith("_panel/") && req.Headers["X-Forwarded-Proto"] != "https")
+            {
+                Reply(ctx, 403, "HTTPS required");
+                return;
             }
             if (path == "_panel/set")
             {

@@ -5,6 +5,8 @@
 // keeps (GET /_portal/webui answers the last ones and how many pages were asked for). It checks the
 // apikey, e-mails (keeps) a fresh code per identifier, confirms codes, keeps passwords, protection
 // state and alerts, and stamps every reply with the current time.
+// It is also the HTTPS end of the web panel stand-in (panel-backup.example, panel-testing.example,
+// download.example, whose names the certificate holds too): their requests go on to it on port 80.
 // Test side: GET /_portal/code?identifier=… (the mail), GET /_portal/alerts, GET /_portal/device?id=…,
 // POST /_portal/set with {"mode": "stale"|"null"|""} to answer with an old stamp or a null payload.
 // Usage: mono PortalServer.exe <cert.pfx>
@@ -66,6 +68,11 @@ static class Program
                 var body = new char[length];
                 for (int read = 0; read < length;) read += reader.Read(body, read, length - read);
                 string path = requestLine[1];
+                if (Array.IndexOf(PanelHosts, ((string)headers["Host"] ?? "").Split(':')[0]) >= 0)
+                {
+                    Relay(ssl, requestLine[0], path, (string)headers["Content-Type"], new string(body));
+                    return;
+                }
                 int status = 200;
                 string reply;
                 string type = "application/json";
@@ -84,6 +91,36 @@ static class Program
                 ssl.Flush();
             }
             catch (Exception ex) { Console.WriteLine("connection failed: " + ex.Message); }
+        }
+    }
+
+    static readonly string[] PanelHosts = { "panel-backup.example", "panel-testing.example", "download.example" };
+
+    // Passes a web panel request on to the panel stand-in, marked as having come over HTTPS, and its
+    // answer (status and bytes) back.
+    static void Relay(Stream ssl, string method, string path, string contentType, string body)
+    {
+        var request = (HttpWebRequest)WebRequest.Create("http://127.0.0.1" + path);
+        request.Method = method;
+        request.Headers["X-Forwarded-Proto"] = "https";
+        if (body.Length > 0)
+        {
+            request.ContentType = contentType;
+            byte[] data = Encoding.UTF8.GetBytes(body);
+            using (var stream = request.GetRequestStream()) stream.Write(data, 0, data.Length);
+        }
+        HttpWebResponse response;
+        try { response = (HttpWebResponse)request.GetResponse(); }
+        catch (WebException ex) when (ex.Response != null) { response = (HttpWebResponse)ex.Response; }
+        using (response)
+        using (var content = new MemoryStream())
+        {
+            response.GetResponseStream().CopyTo(content);
+            Console.WriteLine($"{method} {path} {body} -> panel {(int)response.StatusCode}");
+            byte[] head = Encoding.ASCII.GetBytes($"HTTP/1.1 {(int)response.StatusCode} {response.StatusDescription}\r\nContent-Type: {response.ContentType}\r\nContent-Length: {content.Length}\r\nConnection: close\r\n\r\n");
+            ssl.Write(head, 0, head.Length);
+            content.WriteTo(ssl);
+            ssl.Flush();
         }
     }
 

@@ -51,6 +51,16 @@ namespace PririRex.Tests
         }
 
         [Fact]
+        public void EmailIsSentAsTheFileHoldsItWithoutTheEditorsNewline()
+        {
+            string id = PanelStub.SeedDeviceId();
+            File.WriteAllText(EmailFile, "user+pririrex@example.com\n");
+
+            Assert.Equal("success", RunMain().Trim());
+            Assert.Equal("user+pririrex@example.com", (string)JObject.Parse(PanelStub.Get($"api/v1/clients/{id}?api_key=YOUR_API_KEY"))["email"]);
+        }
+
+        [Fact]
         public void KnownDeviceStopsUnlessBypassRegistersANewId()
         {
             string id = PanelStub.SeedDeviceId();

@@ -130,7 +130,7 @@ namespace PririRex.Tests
         [Fact]
         public void EmailComesFromTheFileOrTheP9AccountTag()
         {
-            File.WriteAllText(EmailFile, "file@example.com");
+            File.WriteAllText(EmailFile, "file@example.com\n");
             Assert.Equal("file@example.com", Find<TextBox>(Open(), "TextBox2").Text);
             form.Dispose();
 
@@ -151,6 +151,9 @@ namespace PririRex.Tests
             {
                 Assert.Equal("tagged@example.com", Find<TextBox>(Open(), "TextBox2").Text);
                 Assert.Contains("P9CID: cust42", PanelStub.ReadLog("pririrex.log"));
+                // Each lookup gives its connection back, so later ones do not wait for a free one.
+                for (int i = 0; i < 2; i++)
+                    Assert.Contains("tagged@example.com", ValneLin.PririRex.Common.webfunctions.httpWebRequest.getP9AccountTag("", "cust42"));
             }
             finally { store.Remove(cert); store.Close(); }
         }

@@ -25,6 +25,15 @@ namespace PririRex.Tests
         }
 
         [Fact]
+        public void EveryTableHasTheRegisterErrorAtIndexOne()
+        {
+            foreach (var table in new[] { CultureInformation.DefaultLang(), CultureInformation.EnglishLang(), CultureInformation.DanishLang(),
+                CultureInformation.DutchLang(), CultureInformation.FrenchLang(), CultureInformation.GermanLang(), CultureInformation.ItalianLang(),
+                CultureInformation.NorwegianLang(), CultureInformation.PortugueseLang(), CultureInformation.SpanishLang(), CultureInformation.SwedishLang() })
+                Assert.NotEqual(table[3], table[1]);   // 3 is the "register device" caption
+        }
+
+        [Fact]
         public void UnknownOrNeutralCultureGetsTheDefaultTable()
         {
             Assert.Equal(CultureInformation.DefaultLang(), WithUICulture("ja-JP", CultureInformation.LoadStrings));

@@ -29,6 +29,13 @@ namespace PririRex.Tests
             Assert.EndsWith("4.8.09032", lines[7]);
             Assert.EndsWith("127.0.0.1", lines[8]);
             Assert.EndsWith("SEEDED-ID", lines[9]);
+
+            // A 64-bit process (or 32-bit Windows) has no Sysnative: the file is read from System32.
+            Directory.CreateDirectory(Path.Combine(windir, "System32"));
+            File.Move(Path.Combine(windir, "Sysnative", "wuaueng.dll"), Path.Combine(windir, "System32", "wuaueng.dll"));
+            Directory.Delete(Path.Combine(windir, "Sysnative"));
+            try { Assert.EndsWith("7.9.9600.18970", PanelStub.Run("pririrex.debugtests.exe", "", "x").Split('\n')[6]); }
+            finally { Directory.Delete(Path.Combine(windir, "System32"), true); }
             Registry.LocalMachine.DeleteSubKeyTree(@"SOFTWARE\ValneLin PririRex");
         }
     }

@@ -81,6 +81,18 @@ namespace PririRex.Tests
         }
 
         [Fact]
+        public void EverySupportChatAppHasAHashKey()
+        {
+            var gui = System.Reflection.Assembly.LoadFrom(PanelStub.BuildDir + "PririRex.exe");
+            var id = gui.GetType("MibeNix.GUI.Models.SupportChatHelper+CustomerlyID");
+            foreach (object app in Enum.GetValues(gui.GetType("MibeNix.GUI.Models.SupportChatHelper+CustomerlyAppIDs")))
+            {
+                id.GetProperty("SetAppId").SetValue(null, app);
+                Assert.NotNull(id.GetProperty("HashKey").GetValue(null));
+            }
+        }
+
+        [Fact]
         public void RestartStartsASkipMutexCopyAndCloseAppEndsIt()
         {
             string script = Path.Combine(PanelStub.Temp, "restart.csx");

@@ -140,6 +140,14 @@ namespace PririRex.Tests
             string login = PasswordSecurity.EncryptPassword("s3cret!", PasswordSecurity.EntropyOption.LoginEntropy);
             Assert.NotEqual("s3cret!", PasswordSecurity.DecryptPassword(login, PasswordSecurity.EntropyOption.ForJSONStructure) ?? "");
 
+            // Another account (another home, so other DPAPI user keys) reads the JSON structure, not a user's secret.
+            string other = Path.Combine(PanelStub.Temp, "otheraccount");
+            string DecryptElsewhere(string encrypted, string option) => PanelStub.CSharp(
+                $"System.Console.Write(MibeNix.CipherLib.PasswordSecurity.DecryptPassword(\"{encrypted}\", MibeNix.CipherLib.PasswordSecurity.EntropyOption.{option}) ?? \"refused\");",
+                $"-r:{PanelStub.BuildDir}PririRex.CommonLib.dll", ("HOME", other), ("XDG_CONFIG_HOME", other + "/.config"));
+            Assert.Equal("refused", DecryptElsewhere(login, "LoginEntropy"));
+            Assert.Equal("s3cret!", DecryptElsewhere(PasswordSecurity.EncryptPassword("s3cret!", PasswordSecurity.EntropyOption.ForJSONStructure), "ForJSONStructure"));
+
             string hashed = PasswordSecurity.HashPassword("s3cret!");
             Assert.True(PasswordSecurity.VerifyHash("s3cret!", hashed));
             Assert.False(PasswordSecurity.VerifyHash("wrong", hashed));
@@ -211,6 +219,11 @@ namespace PririRex.Tests
             Assert.True(result.Success, result.Error);
             Assert.Equal("sum=5", result.Output.Trim());
 
+            // Output written just before the exit is kept; quotes stay inside the command.
+            File.WriteAllText(script, "1..3000; Write-Output 'last line'");
+            Assert.EndsWith("last line", (await PowerShellHelper.RunPowerShellScriptAsync(script)).Output.TrimEnd());
+            Assert.EndsWith("last line", (await PowerShellHelper.RunPowerShellCommandAsync("1..3000; Write-Output \"last line\"")).Output.TrimEnd());
+
             var failed = await PowerShellHelper.RunPowerShellCommandAsync("exit 3");
             Assert.Equal(3, failed.ExitCode);
             Assert.False(failed.Success);
@@ -254,6 +267,26 @@ namespace PririRex.Tests
             LogFunctions.Log("ERROR", "after " + marker);
             Assert.EndsWith("[ERROR] after " + marker, File.ReadAllText(PririRexData.IGErrorLogFile).TrimEnd());
             Assert.True(new FileInfo(PririRexData.IGErrorLogFile + ".0").Length > 10 * 1024 * 1024);
+        }
+
+        [Fact]
+        public void LogWithoutItsConfigKeepsErrorsAndSurvivesAFailedRotation()
+        {
+            // A library copy without its .config, logging to a full log whose rotation fails (a folder holds the backup's name).
+            string dir = Path.Combine(PanelStub.Temp, "logcase");
+            if (Directory.Exists(dir)) Directory.Delete(dir, true);
+            Directory.CreateDirectory(Path.Combine(dir, "Pririrex.log.0"));
+            File.Copy(Path.Combine(PanelStub.BuildDir, "PririRex.CommonLib.dll"), Path.Combine(dir, "PririRex.CommonLib.dll"));
+            using (var log = File.Create(Path.Combine(dir, "Pririrex.log"))) log.SetLength(10 * 1024 * 1024 + 1);
+            try
+            {
+                string output = PanelStub.CSharp("MibeNix.LogManager.LogFunctions.Log(\"ERROR\", \"kept\"); System.Console.Write(\"done\");",
+                    $"-r:{dir}/PririRex.CommonLib.dll", ("TMPDIR", dir), ("MONO_PATH", PanelStub.BuildDir));
+                Assert.Contains("Could not rotate error log", output);
+                Assert.EndsWith("done", output);
+                Assert.EndsWith("[ERROR] kept", File.ReadAllText(Path.Combine(dir, "Pririrex.log")).TrimEnd());
+            }
+            finally { Directory.Delete(dir, true); }
         }
     }
 }

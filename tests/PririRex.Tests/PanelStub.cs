@@ -13,7 +13,7 @@ namespace PririRex.Tests
     /// <summary>The web panel stand-in as the tests see it: started when it is not answering.</summary>
     public static class PanelStub
     {
-        public const string Url = "http://panel-backup.example/";
+        public const string Url = "https://panel-backup.example/";
         public static readonly string BuildDir = AppDomain.CurrentDomain.BaseDirectory;
         public static readonly string Temp = Environment.GetEnvironmentVariable("temp") ?? Path.GetTempPath();
 
@@ -39,6 +39,21 @@ namespace PririRex.Tests
                 string output = p.StandardOutput.ReadToEnd();
                 p.WaitForExit();
                 return output;
+            }
+        }
+
+        /// <summary>Runs C# in a fresh process (csharp, with these options and environment variables) and returns what it printed.</summary>
+        public static string CSharp(string code, string options = "", params (string name, string value)[] environment)
+        {
+            string script = Path.Combine(Temp, "fresh.csx");
+            File.WriteAllText(script, code);
+            var start = new ProcessStartInfo("csharp", options + " " + script) { UseShellExecute = false, RedirectStandardOutput = true };
+            foreach (var (name, value) in environment) start.EnvironmentVariables[name] = value;
+            using (var p = Process.Start(start))
+            {
+                string output = p.StandardOutput.ReadToEnd();
+                p.WaitForExit();
+                return output.Trim();
             }
         }
 

@@ -17,15 +17,7 @@ namespace PririRex.Tests
         const string Session = @"SYSTEM\CurrentControlSet\Control\Session Manager";
 
         /// <summary>Runs C# in a fresh process, which reads the registry as another program does, and returns what it printed.</summary>
-        static string Fresh(string code)
-        {
-            string script = Path.Combine(PanelStub.Temp, "fresh.csx");
-            File.WriteAllText(script, code);
-            var p = Process.Start(new ProcessStartInfo("csharp", script) { UseShellExecute = false, RedirectStandardOutput = true });
-            string value = p.StandardOutput.ReadToEnd();
-            p.WaitForExit();
-            return value.Trim();
-        }
+        static string Fresh(string code) => PanelStub.CSharp(code);
 
         /// <summary>Reads (or first sets) an adapter's name servers.</summary>
         static string NameServer(string id, string set = null) =>
@@ -113,6 +105,47 @@ System.Console.Write(k.GetValue(""NameServer""));");
                 F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.MinValue);
                 exits.Clear();
             }
+        }
+
+        [Fact]
+        public void StopLeavesNoRespawnBehind()
+        {
+            var dns = typeof(PririRexService).Assembly.GetType("MibeNix.Service.Dns");
+            FieldInfo F(string name) => dns.GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static);
+            void Stop() => dns.GetMethod("StopDnsIfRunning").Invoke(null, null);
+            string program = Path.Combine(PanelStub.Temp, "dns-server.sh");   // stands for a running pririrex.dns.exe
+            File.WriteAllText(program, "#!/bin/sh\nexec sleep 60\n");
+            Process.Start("chmod", "+x " + program).WaitForExit();
+            try
+            {
+                dns.GetMethod("StartDNS").Invoke(null, new object[] { program });
+                Stop();   // the killed server's exit must not bring it back
+                System.Threading.Thread.Sleep(2000);
+                Assert.Null(F("_dnsProc").GetValue(null));
+
+                F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.UtcNow.AddSeconds(2));
+                dns.GetMethod("ScheduleDnsRespawn").Invoke(null, new object[] { false });
+                Stop();   // a respawn still waiting must not run
+                System.Threading.Thread.Sleep(4000);
+                Assert.Null(F("_dnsProc").GetValue(null));
+            }
+            finally
+            {
+                Stop();
+                Process.Start("pkill", "-f pririrex.dns.exe").WaitForExit();
+                F("_dnsRespawnCount").SetValue(null, 0);
+                F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.MinValue);
+                ((System.Collections.Generic.Queue<DateTime>)F("_dnsExitTimes").GetValue(null)).Clear();
+            }
+        }
+
+        [Fact]
+        public void WatcherFixesWhenAnyChangedAdapterLostLoopback()
+        {
+            var holdsLoopback = typeof(PririRexService).Assembly.GetType("MibeNix.Service.DnsWatcher").GetMethod("ContainsLocalDnsFor", BindingFlags.NonPublic | BindingFlags.Static);
+            var snapshot = new System.Collections.Generic.Dictionary<string, string> { ["{a}"] = "127.0.0.1,10.1.1.1|", ["{b}"] = "9.9.9.9|" };
+            Assert.False((bool)holdsLoopback.Invoke(null, new object[] { snapshot, new[] { "{a}", "{b}" } }));
+            Assert.True((bool)holdsLoopback.Invoke(null, new object[] { snapshot, new[] { "{a}" } }));
         }
 
         [Fact]

@@ -50,6 +50,27 @@ namespace PririRex.Tests
         }
 
         [Fact]
+        public void UpdaterWaitsForAServiceThatStopsSlowly()
+        {
+            var sc = RegisterUpdateService();
+            StopIfRunning(sc);
+            try
+            {
+                sc.Start();
+                sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                int first = Pid();
+                Process.Start("kill", "-STOP " + first).WaitForExit();   // it takes the stop request but ends only when continued
+                var updater = Process.Start(new ProcessStartInfo("mono", $"\"{PanelStub.BuildDir}pririrex.updater.exe\"") { UseShellExecute = false });
+                System.Threading.Thread.Sleep(7000);
+                Process.Start("kill", "-CONT " + first).WaitForExit();
+                Assert.True(updater.WaitForExit(30000));
+                sc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(20));
+                Assert.NotEqual(first, Pid());
+            }
+            finally { StopIfRunning(sc); }
+        }
+
+        [Fact]
         public void RefreshKillsTheServiceProcessOrLogsWhyNot()
         {
             string program = Path.Combine(PanelStub.Temp, "pririrex.service");

@@ -132,6 +132,16 @@ namespace PririRex.Tests
                 Assert.Equal(9100, Parse(await VerifyHelper.SendCode(email, "email")).code);
             }
             finally { Mode(""); }
+
+            // No reply at all: the requests that check no timestamp refuse it as well.
+            Env.ActiveAPIUrl = "https://ast.prod-portal.example:1/api/v1/";
+            try
+            {
+                Assert.Equal(9100, Parse(await VerifyHelper.SendCode(email, "reset")).code);
+                Assert.Equal(9100, Parse(await VerifyHelper.SendCode(email, "device")).code);
+                Assert.Equal(9100, Parse(await VerifyHelper.VerifyReset(email, "new-password", "123456")).code);
+            }
+            finally { CheckEnv.checkEnvironMent(); }
         }
 
         [Fact]

@@ -95,11 +95,16 @@ Public Class UninstallerTests
 
     <Fact>
     Public Sub DisableOnlyArgumentSelectsTheDisableMode()
-        Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(PanelStub.BuildDir, "pririrex.uninstaller.exe") & """ --disable-only") With {.UseShellExecute = False})
-        Try
-            Assert.True(PanelStub.WaitFor(Function() PanelStub.ReadLog("pririrex.log").TrimEnd().EndsWith("]Disable Requested.")))
-        Finally
-            p.Kill()
-        End Try
+        ' Also when another argument follows it.
+        For Each args As String In {"--disable-only", "--disable-only --from-gui"}
+            Dim before As Integer = PanelStub.ReadLog("pririrex.log").Length
+            Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(PanelStub.BuildDir, "pririrex.uninstaller.exe") & """ " & args) With {.UseShellExecute = False})
+            Try
+                Assert.True(PanelStub.WaitFor(Function() PanelStub.ReadLog("pririrex.log").Substring(before).Contains(" Requested.")))
+                Assert.EndsWith("]Disable Requested.", PanelStub.ReadLog("pririrex.log").TrimEnd())
+            Finally
+                p.Kill()
+            End Try
+        Next
     End Sub
 End Class

@@ -36,6 +36,21 @@ Public Class UpdaterServiceTests
     End Sub
 
     <Fact>
+    Public Sub StartReturnsBeforeTheUpdateRuns()
+        Dim msi As String = Path.Combine(PanelStub.Temp, "release.msi")
+        File.WriteAllText(msi, "release " & Guid.NewGuid().ToString())
+        ServiceSideTests.RegisterUpdateService()
+        PanelStub.Set("version=9.9.9&msi=" & msi)
+        Dim before As Integer = PanelStub.ReadLog("pririrex_update.log").Length
+        Dim service As Object = Activator.CreateInstance(Reflection.Assembly.LoadFrom(Path.Combine(PanelStub.BuildDir, "pririrex.updaterservice.exe")).GetType("ValneLin.PririRex.UpdaterService.Service1"))
+        service.GetType().GetMethod("OnStart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(service, New Object() {New String() {}})
+
+        ' The service start timeout allows no download and install inside OnStart.
+        Assert.DoesNotContain("Update Success", PanelStub.ReadLog("pririrex_update.log").Substring(before))
+        Assert.True(PanelStub.WaitFor(Function() PanelStub.ReadLog("pririrex_update.log").Substring(before).Contains("Update Success")))
+    End Sub
+
+    <Fact>
     Public Sub SameVersionDownloadsNothing()
         Dim log As String = RunService("1.0.0", "")
         Assert.Contains("Current: 1.0.0", log)

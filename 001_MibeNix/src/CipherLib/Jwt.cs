@@ -115,9 +115,9 @@ namespace MibeNix.CipherLib
                     return null;
                 }
 
-                // Only the first address is tried. The socket below is IPv4, so an IPv6 first
-                // address makes Connect throw, and the method returns null.
-                var ipEndPoint = new IPEndPoint(addresses[0], 123);
+                // Only one address is tried: the first IPv4 one, since the socket below is IPv4.
+                // With none, Connect throws and the method returns null.
+                var ipEndPoint = new IPEndPoint(Array.Find(addresses, a => a.AddressFamily == AddressFamily.InterNetwork) ?? addresses[0], 123);
                 LogFunctions.Log(LogFunctions.LogType.DEBUG, $"Connecting to NTP server: {ipEndPoint}");
 
                 using var socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);

@@ -7,8 +7,8 @@ using System.Text;
 namespace MibeNix.CipherLib
 {
     /// <summary>
-    /// DPAPI encryption tied to the local machine, plus BCrypt hashing. Every method logs failures
-    /// and returns null, "" or false instead of throwing.
+    /// DPAPI encryption tied to the current user (the JSON structure to the local machine), plus
+    /// BCrypt hashing. Every method logs failures and returns null, "" or false instead of throwing.
     /// </summary>
     public static class PasswordSecurity
     {
@@ -43,6 +43,9 @@ namespace MibeNix.CipherLib
             }
         }
 
+        static DataProtectionScope Scope(EntropyOption option) =>
+            option == EntropyOption.ForJSONStructure ? DataProtectionScope.LocalMachine : DataProtectionScope.CurrentUser;
+
         // Prepared functions
         // Encrypts a plain text
         public static string? EncryptPassword(string password, EntropyOption entropyOption)
@@ -58,9 +61,10 @@ namespace MibeNix.CipherLib
                 // gets the entropy and converts it to bytes
                 byte[] byteEntropy = Encoding.Unicode.GetBytes(entropy);
 
-                // LocalMachine scope means any account on this machine can decrypt the data, but
-                // another machine cannot.
-                byte[] encrypted = ProtectedData.Protect(byteOfPassword, byteEntropy, DataProtectionScope.LocalMachine);
+                // Secrets are bound to the user who stored them; only the JSON structure, which the
+                // service reads after the download wrote it, is readable by any account on this
+                // machine. Another machine can decrypt neither.
+                byte[] encrypted = ProtectedData.Protect(byteOfPassword, byteEntropy, Scope(entropyOption));
 
                 // Base64 lets the ciphertext be stored as text. DecryptPassword reverses this
                 // first.
@@ -95,7 +99,7 @@ namespace MibeNix.CipherLib
                 byte[] entropyBytes = Encoding.Unicode.GetBytes(entropy);
                 
                 // Decrypts the user input and converts it back to a normal string
-                byte[] decryptedBytes = ProtectedData.Unprotect(encryptedBytes, entropyBytes, DataProtectionScope.LocalMachine);
+                byte[] decryptedBytes = ProtectedData.Unprotect(encryptedBytes, entropyBytes, Scope(entropyOption));
                 return Encoding.Unicode.GetString(decryptedBytes);
             }
             catch (Exception ex)

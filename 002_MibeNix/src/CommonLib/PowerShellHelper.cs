@@ -110,8 +110,8 @@ namespace MibeNix.CommonLib
                     }
 
                     // WaitForExit(int) returning true does not guarantee that the redirected
-                    // streams have drained, so the last output lines may not have reached the
-                    // builders yet.
+                    // streams have drained; the wait without a timeout returns once they have.
+                    process.WaitForExit();
                     string output = outputBuilder.ToString();
                     string error = errorBuilder.ToString();
                     int exitCode = process.ExitCode;
@@ -203,7 +203,8 @@ namespace MibeNix.CommonLib
                 var startInfo = new ProcessStartInfo
                 {
                     FileName = "powershell.exe",
-                    Arguments = $"-ExecutionPolicy Bypass -Command \"{command}\"",
+                    // Quotes inside the command are escaped so that it stays one argument.
+                    Arguments = $"-ExecutionPolicy Bypass -Command \"{command.Replace("\"", "\\\"")}\"",
                     RedirectStandardOutput = true,
                     RedirectStandardError = true,
                     UseShellExecute = false,
@@ -255,6 +256,8 @@ namespace MibeNix.CommonLib
                         }
                     }
 
+                    // Lets the redirected streams drain, as in RunPowerShellScriptAsync.
+                    process.WaitForExit();
                     return new PowerShellResult
                     {
                         Output = outputBuilder.ToString(),

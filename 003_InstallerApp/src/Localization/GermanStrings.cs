@@ -82,7 +82,7 @@ namespace InstallerApp.Localization
             { "dialogs.upgrading_from_to", "Upgrade von Version {0} auf {1}" },
 
             // Installation Buttons and UI
-            { "install.button_install", "Installeren" },
+            { "install.button_install", "Installieren" },
             { "install.tagline", "Jetzt installieren und genießen" },
 
             // Languages

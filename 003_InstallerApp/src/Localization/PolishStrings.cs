@@ -54,10 +54,10 @@ namespace InstallerApp.Localization
         /// </summary>
         private readonly Dictionary<string, string> _strings = new Dictionary<string, string>
         {
-            { "dialogs.cancelbutton", "Cancel" }
+            { "dialogs.cancelbutton", "Anuluj" }
             , { "dialogs.cancel_confirmation.message", "Czy na pewno chcesz anulować instalację? Bieżący proces zostanie zatrzymany." }
             , { "dialogs.cancel_confirmation.title", "Anuluj instalację" }
-            , { "dialogs.closebutton", "Close" }
+            , { "dialogs.closebutton", "Zamknij" }
             , { "dialogs.could_not_determine_version", "Nie można określić zainstalowanej wersji: {0}" }
             , { "dialogs.installation_cancelled_current", "Instalacja anulowana, bieżąca wersja PririRex zainstalowana" }
             , { "dialogs.installation_cancelled_newer", "Instalacja anulowana, nowsza wersja PririRex zainstalowana" }

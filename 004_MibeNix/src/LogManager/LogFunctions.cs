@@ -32,8 +32,7 @@ namespace MibeNix.LogManager
         };
 
         /// <summary>
-        /// A missing key gives null and falls back to ERROR, but a config failure returns an empty
-        /// string, which matches no level.
+        /// A missing key or a config failure gives null, which falls back to ERROR.
         /// </summary>
         private static string ERROR_LEVEL_LOGGING = GetLoggerConfiguration("App_ErrorLevelLogging") ?? "ERROR";
         private static string SERVICE_ERROR_LEVEL_LOGGING = GetLoggerConfiguration("Service_ErrorLevelLogging") ?? "ERROR";
@@ -81,7 +80,7 @@ namespace MibeNix.LogManager
                 // Logging here can run before the threshold fields are initialised, so those
                 // fields may still be null.
                 Log("ERROR", "Could not get value from GetConfig for " + key + " - " + ex.Message);
-                return "";
+                return null;
             }
         }
 
@@ -173,9 +172,9 @@ namespace MibeNix.LogManager
             }
             catch (Exception ex)
             {
-                // Re-entering Log from inside the held lock works because the lock is reentrant on
-                // the same thread.
-                Log("ERROR", "Could not rotate error log: " + ex.Message);
+                // Written to the console, as the other log failures are: Log would rotate again and
+                // fail the same way.
+                Console.WriteLine("Could not rotate error log: " + ex.Message);
             }
         }
     }

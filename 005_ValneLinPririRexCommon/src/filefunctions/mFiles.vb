@@ -8,9 +8,10 @@ Public Module mFiles
     Public Function ReadFile(filepath As String) As String
         If File.Exists(filepath) Then
             Try
-                Dim Reader As StreamReader = My.Computer.FileSystem.OpenTextFileReader(filepath)
-                Dim _line As String = Reader.ReadToEnd
-                Return _line
+                Using Reader As StreamReader = My.Computer.FileSystem.OpenTextFileReader(filepath)
+                    Dim _line As String = Reader.ReadToEnd
+                    Return _line
+                End Using
             Catch ex As Exception
                 clog.Log_Err(ex.Message)
             End Try

@@ -7,11 +7,11 @@ Imports System.Net.Security
 
 Namespace webfunctions
 Public Module httpWebRequest
-    Private Const BinaryURL As String = "http://download.example/pririrex/binary/ValneLin-PririRex.msi"
+    Private Const BinaryURL As String = "https://download.example/pririrex/binary/ValneLin-PririRex.msi"
 
     Dim postData As String
-    Private WebPanel As String = "http://panel-backup.example"
-    Private TestPanel As String = "http://panel-testing.example"
+    Private WebPanel As String = "https://panel-backup.example"
+    Private TestPanel As String = "https://panel-testing.example"
     Private API_KEY As String = "YOUR_API_KEY"
     Private DEBUG As Boolean = False
 
@@ -125,37 +125,37 @@ Public Module httpWebRequest
                 End Try
             End If
 
-            postData = "api_key=" & API_KEY & "&"
+            postData = "api_key=" & WebUtility.UrlEncode(API_KEY) & "&"
             If api_type = "register" Then
-                postData = postData & "device_name=" & device_name & "&version=" & app_version & "&geo=" & geo & "&"
+                postData = postData & "device_name=" & WebUtility.UrlEncode(device_name) & "&version=" & WebUtility.UrlEncode(app_version) & "&geo=" & WebUtility.UrlEncode(geo) & "&"
             End If
 
             If api_type = "check" Then
-                postData = postData & "device_name=" & device_name & "&version=" & app_version & "&"
+                postData = postData & "device_name=" & WebUtility.UrlEncode(device_name) & "&version=" & WebUtility.UrlEncode(app_version) & "&"
             End If
 
             If api_type = "disable" Then
-                postData = postData & "code=" & discode & "&"
+                postData = postData & "code=" & WebUtility.UrlEncode(discode) & "&"
             End If
 
             If api_type = "uninstall" Then
-                postData = postData & "code=" & discode & "&"
+                postData = postData & "code=" & WebUtility.UrlEncode(discode) & "&"
             End If
 
             If api_type.Contains("alert") Then
-                postData = postData & "alert=" & alert_type & "&"
+                postData = postData & "alert=" & WebUtility.UrlEncode(alert_type) & "&"
             End If
 
             If api_type.Contains("alert") AndAlso alert_program <> "" Then
-                postData = postData & "program=" & alert_program & "&"
+                postData = postData & "program=" & WebUtility.UrlEncode(alert_program) & "&"
             End If
 
             If message <> "" Then
-                postData = postData & "message=" & message & "&"
+                postData = postData & "message=" & WebUtility.UrlEncode(message) & "&"
             End If
 
             If email <> "" Then
-                postData = postData & "email=" & email
+                postData = postData & "email=" & WebUtility.UrlEncode(email)
             End If
 
             Dim byteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
@@ -251,9 +251,11 @@ Public Module httpWebRequest
             Dim resp As HttpWebResponse = req.GetResponse()
             Dim sr As StreamReader = New StreamReader(resp.GetResponseStream())
             Dim responseString As String = sr.ReadToEnd()
+            resp.Close()
 
             Return responseString
         Catch ex As Exception
+            TryCast(ex, WebException)?.Response?.Close()
             clog.Log_Err("getP9AccountTag: " & ex.Message)
 
             If ex.Message.Contains("403") Then

@@ -89,7 +89,8 @@ namespace MibeNix.GUI.Models
                     { CustomerlyHashKeys.atc_prod, "customerly_prod_hash_key" },
                     { CustomerlyHashKeys.atc_testing, "customerly_testing_hash_key" },
                     { CustomerlyHashKeys.mm_prod, "customerly_mm_prod_hash_key" },
-                    { CustomerlyHashKeys.mm_testing, "customerly_mm_testing_hash_key" }
+                    { CustomerlyHashKeys.mm_testing, "customerly_mm_testing_hash_key" },
+                    { CustomerlyHashKeys.live247, "customerly_live247_hash_key" }
                 };
 
             public static CustomerlyHashKeys SetHashKey
@@ -98,10 +99,6 @@ namespace MibeNix.GUI.Models
                 set => _hashKey = value;
             }
 
-            /// <summary>
-            /// hashKeyMappings has no live247 entry, so after SetAppId = live247 reading HashKey
-            /// throws KeyNotFoundException.
-            /// </summary>
             public static string HashKey => hashKeyMappings[_hashKey];
         }
 

@@ -33,7 +33,7 @@ namespace ValneLin.PririRex.Check
 
         public static void ResumeProcess(int pid)
         {
-            var process = Process.GetProcessById(pid);
+            using var process = Process.GetProcessById(pid);
 
             if (process.ProcessName == string.Empty)
                 return;

@@ -140,6 +140,8 @@ namespace MibeNix.Update.IPC
 
                     // Read single message response
                     var buffer = new byte[4096];
+                    var chars = new char[Encoding.UTF8.GetMaxCharCount(buffer.Length)];
+                    var decoder = Encoding.UTF8.GetDecoder();
                     var sb = new StringBuilder();
                     do
                     {
@@ -147,9 +149,9 @@ namespace MibeNix.Update.IPC
                         // larger than 4096 bytes is joined from chunks.
                         int read = await client.ReadAsync(buffer, 0, buffer.Length, cts.Token).ConfigureAwait(false);
                         if (read == 0) break; // disconnect
-                        // Decoding each chunk on its own can split a multibyte UTF-8 character
-                        // that crosses a 4096-byte boundary.
-                        var chunk = Encoding.UTF8.GetString(buffer, 0, read);
+                        // The decoder keeps the bytes of a multibyte UTF-8 character that crosses
+                        // a 4096-byte boundary for the next chunk.
+                        var chunk = new string(chars, 0, decoder.GetChars(buffer, 0, read, chars, 0));
                         sb.Append(chunk);
                     } while (!client.IsMessageComplete);
 
