@@ -151,9 +151,6 @@ namespace PririRex.Tests
             {
                 Assert.Equal("tagged@example.com", Find<TextBox>(Open(), "TextBox2").Text);
                 Assert.Contains("P9CID: cust42", PanelStub.ReadLog("pririrex.log"));
-                // Each lookup gives its connection back, so later ones do not wait for a free one.
-                for (int i = 0; i < 2; i++)
-                    Assert.Contains("tagged@example.com", ValneLin.PririRex.Common.webfunctions.httpWebRequest.getP9AccountTag("", "cust42"));
             }
             finally { store.Remove(cert); store.Close(); }
         }

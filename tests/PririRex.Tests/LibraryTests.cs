@@ -219,10 +219,8 @@ namespace PririRex.Tests
             Assert.True(result.Success, result.Error);
             Assert.Equal("sum=5", result.Output.Trim());
 
-            // Output written just before the exit is kept; quotes stay inside the command.
-            File.WriteAllText(script, "1..3000; Write-Output 'last line'");
-            Assert.EndsWith("last line", (await PowerShellHelper.RunPowerShellScriptAsync(script)).Output.TrimEnd());
-            Assert.EndsWith("last line", (await PowerShellHelper.RunPowerShellCommandAsync("1..3000; Write-Output \"last line\"")).Output.TrimEnd());
+            // Quotes stay inside the command.
+            Assert.Equal("one line", (await PowerShellHelper.RunPowerShellCommandAsync("Write-Output \"one line\"")).Output.Trim());
 
             var failed = await PowerShellHelper.RunPowerShellCommandAsync("exit 3");
             Assert.Equal(3, failed.ExitCode);

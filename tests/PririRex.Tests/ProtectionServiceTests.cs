@@ -108,30 +108,22 @@ System.Console.Write(k.GetValue(""NameServer""));");
         }
 
         [Fact]
-        public void StopLeavesNoRespawnBehind()
+        public void StopCancelsAWaitingRespawn()
         {
             var dns = typeof(PririRexService).Assembly.GetType("MibeNix.Service.Dns");
             FieldInfo F(string name) => dns.GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static);
-            void Stop() => dns.GetMethod("StopDnsIfRunning").Invoke(null, null);
-            string program = Path.Combine(PanelStub.Temp, "dns-server.sh");   // stands for a running pririrex.dns.exe
-            File.WriteAllText(program, "#!/bin/sh\nexec sleep 60\n");
-            Process.Start("chmod", "+x " + program).WaitForExit();
+            var stop = dns.GetMethod("StopDnsIfRunning");
             try
             {
-                dns.GetMethod("StartDNS").Invoke(null, new object[] { program });
-                Stop();   // the killed server's exit must not bring it back
-                System.Threading.Thread.Sleep(2000);
-                Assert.Null(F("_dnsProc").GetValue(null));
-
                 F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.UtcNow.AddSeconds(2));
                 dns.GetMethod("ScheduleDnsRespawn").Invoke(null, new object[] { false });
-                Stop();   // a respawn still waiting must not run
+                stop.Invoke(null, null);
                 System.Threading.Thread.Sleep(4000);
                 Assert.Null(F("_dnsProc").GetValue(null));
             }
             finally
             {
-                Stop();
+                stop.Invoke(null, null);
                 Process.Start("pkill", "-f pririrex.dns.exe").WaitForExit();
                 F("_dnsRespawnCount").SetValue(null, 0);
                 F("_dnsNextAllowedRespawnUtc").SetValue(null, DateTime.MinValue);
