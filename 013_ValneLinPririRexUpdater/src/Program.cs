@@ -1,7 +1,6 @@
 using ValneLin.PririRex.Updater.UpdaterHandle;
 using System;
 using System.ServiceProcess;
-using System.Threading;
 
 namespace ValneLin.PririRex.Updater
 {

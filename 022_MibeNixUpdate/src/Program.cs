@@ -91,13 +91,13 @@ namespace MibeNix.Update
                     using (var sc = new ServiceController(s))
                     {
                         var status = sc.Status;
-                        // A running or starting service is stopped first, and a stopping one is
-                        // waited for, so Start does not throw on a service not yet stopped.
+                        // A running or starting service is stopped first; the wait below, also for
+                        // one already stopping, keeps Start from throwing on a service not yet
+                        // stopped.
                         if (status != ServiceControllerStatus.Stopped && status != ServiceControllerStatus.StopPending)
                         {
                             Logger.debug("Stopping the service...");
                             sc.Stop();
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30));
                         }
 
                         sc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30));
