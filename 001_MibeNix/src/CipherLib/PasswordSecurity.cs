@@ -68,7 +68,7 @@ namespace MibeNix.CipherLib
 
                 // Base64 lets the ciphertext be stored as text. DecryptPassword reverses this
                 // first.
-                return Convert.ToBase64String(encrypted); ;
+                return Convert.ToBase64String(encrypted);
             }
             catch (Exception ex)
             {
@@ -126,8 +126,7 @@ namespace MibeNix.CipherLib
             {
                 // The library's default work factor is used, and a random salt is stored inside
                 // the returned string.
-                string hashed = BCrypt.Net.BCrypt.HashPassword(password);
-                return hashed;
+                return BCrypt.Net.BCrypt.HashPassword(password);
             }
             catch (Exception ex)
             {
@@ -153,9 +152,7 @@ namespace MibeNix.CipherLib
             {
                 // The password is pre-hashed with SHA384 (enhanced mode) before the check. Hashes
                 // from HashPassword above are not made this way, so they do not verify here.
-                bool success = BCrypt.Net.BCrypt.Verify(password, alreadyHashed, false, BCrypt.Net.HashType.SHA384);
-
-                return success;
+                return BCrypt.Net.BCrypt.Verify(password, alreadyHashed, false, BCrypt.Net.HashType.SHA384);
             }
             catch (Exception ex)
             {

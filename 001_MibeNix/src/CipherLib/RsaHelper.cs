@@ -23,9 +23,7 @@ namespace MibeNix.CipherLib
 
                 byte[] x509Key = System.Convert.FromBase64String(pemKey);
                 // Decode the X509 public key into its components
-                var rsaProvider = DecodeX509PublicKey(x509Key);
-
-                return rsaProvider;
+                return DecodeX509PublicKey(x509Key);
             }
             catch (Exception ex)
             {
@@ -165,7 +163,7 @@ namespace MibeNix.CipherLib
                         byte[] exponent = binaryReader.ReadBytes(exponentSize);
 
                         // Create new RSA key using the decoded values
-                        RSACryptoServiceProvider rsaProgoder = new RSACryptoServiceProvider();
+                        RSACryptoServiceProvider rsaProvider = new RSACryptoServiceProvider();
 
                         RSAParameters parameters = new RSAParameters()
                         {
@@ -175,9 +173,9 @@ namespace MibeNix.CipherLib
 
                         // Only Modulus and Exponent are set, so the key can verify signatures but
                         // cannot sign.
-                        rsaProgoder.ImportParameters(parameters);
+                        rsaProvider.ImportParameters(parameters);
 
-                        return rsaProgoder;
+                        return rsaProvider;
                     }
                     catch (Exception ex)
                     {
