@@ -45,7 +45,7 @@ namespace MibeNix.GUI
                 }
             }
 
-            CheckEnv.checkEnvironMent();
+            CheckEnv.checkEnvironment();
             Cef.Initialize(new CefSettings { CachePath = Path.Combine(PririRexData.ASDataFolder, "cache") });
             Application.EnableVisualStyles();
             FrmN = new Form { Text = "ValneLin PririRex", Size = new Size(1100, 720), StartPosition = FormStartPosition.CenterScreen };

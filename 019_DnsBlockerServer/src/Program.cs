@@ -53,7 +53,7 @@ namespace DnsBlockerServer
             {
                 // Initialize device ID first
                 MibeNix.SessionManager.User.UserDeviceLicenceInfo.DeviceID = await MibeNix.CommonLib.DeviceIdManager.GetDeviceIdAsync();
-                Console.WriteLine("Loaded Environment = " + MibeNix.CommonLib.CheckEnv.checkEnvironMent().ToString());
+                Console.WriteLine("Loaded Environment = " + MibeNix.CommonLib.CheckEnv.checkEnvironment().ToString());
             }
             catch (Exception ex)
             {

@@ -156,7 +156,7 @@ namespace PririRex.Tests
         [Fact]
         public void EnvironmentDefaultsToProduction()
         {
-            Assert.Equal(0, CheckEnv.checkEnvironMent());
+            Assert.Equal(0, CheckEnv.checkEnvironment());
             Assert.Equal(Env.ProdAPIUrl, Env.ActiveAPIUrl);
             Assert.Equal(Env.nonExposedProdApiKey, Env.ActiveApiKey);
             Assert.False(CheckEnv.isTesting());
@@ -241,8 +241,8 @@ namespace PririRex.Tests
 
             Assert.Equal("removed", DarkWebScannerHelper.removeProactiveDw(4).result);
             Assert.Equal("exists", DarkWebScannerHelper.addProactiveDw("USER1@example.com", "email").result);
-            Assert.Equal("noentry", DarkWebScannerHelper.getBraechInfo(4).result);
-            Assert.Equal("null", DarkWebScannerHelper.getBraechInfo(5).result);
+            Assert.Equal("noentry", DarkWebScannerHelper.getBreachInfo(4).result);
+            Assert.Equal("null", DarkWebScannerHelper.getBreachInfo(5).result);
             Assert.Equal("added", DarkWebScannerHelper.addProactiveDw("new@example.com", "email").result);
             Assert.Contains("\"id\": 11", DarkWebScannerHelper.populateDwSubs());
         }

@@ -18,7 +18,7 @@ namespace PririRex.Tests
 
         public SessionManagerTests()
         {
-            CheckEnv.checkEnvironMent();
+            CheckEnv.checkEnvironment();
             User.UserDeviceLicenceInfo.DeviceID = "DEVICE-" + Guid.NewGuid().ToString("N");
         }
 
@@ -141,7 +141,7 @@ namespace PririRex.Tests
                 Assert.Equal(9100, Parse(await VerifyHelper.SendCode(email, "device")).code);
                 Assert.Equal(9100, Parse(await VerifyHelper.VerifyReset(email, "new-password", "123456")).code);
             }
-            finally { CheckEnv.checkEnvironMent(); }
+            finally { CheckEnv.checkEnvironment(); }
         }
 
         [Fact]

@@ -29,7 +29,7 @@ namespace MibeNix.CommonLib
 
 
         
-        public static int checkEnvironMent()
+        public static int checkEnvironment()
         {
             // User scope is checked before Machine scope, so a per-user setting overrides the
             // machine value.

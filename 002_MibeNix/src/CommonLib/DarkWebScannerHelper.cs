@@ -77,8 +77,7 @@ namespace MibeNix.CommonLib
             string filePath = Path.Combine(PririRexData.ASDataFolder, "dwps.json");
             if (IOChecks.FileExists(filePath))
             {
-                string json = FileWriteRead.ReadFromFile(filePath);
-                return json;
+                return FileWriteRead.ReadFromFile(filePath);
             }
             return string.Empty;
         }
@@ -117,7 +116,7 @@ namespace MibeNix.CommonLib
                     {
                         id = newId,
                         value = value,
-                        type = type.ToString(),
+                        type = type,
                         info = null,
                         status = "unchecked",
                         count = 0
@@ -135,7 +134,7 @@ namespace MibeNix.CommonLib
                     {
                         id = 1,
                         value = value,
-                        type = type.ToString(),
+                        type = type,
                         info = null,
                         status = "unchecked",
                         count = 0
@@ -188,7 +187,7 @@ namespace MibeNix.CommonLib
         /// Returns the entry's breach info serialised to JSON, which is the text "null" for an
         /// entry not yet checked.
         /// </summary>
-        public static ResponseDW getBraechInfo(int id)
+        public static ResponseDW getBreachInfo(int id)
         {
             string filePath = Path.Combine(PririRexData.ASDataFolder, "dwps.json");
             if (!IOChecks.FileExists(filePath))

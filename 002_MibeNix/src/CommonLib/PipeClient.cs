@@ -25,8 +25,7 @@ namespace MibeNix.CommonLib
             
             // Each connect attempt waits only 200 ms, so with five attempts and 100 ms pauses this
             // gives up after roughly 1.5 seconds.
-            string response = await SendMessageToPipe(message, pipeName, 200);
-            return response;
+            return await SendMessageToPipe(message, pipeName, 200);
         }
         /// <summary>
         /// Returns "pipe_closed" when no connection is made, "" on any exception, and otherwise the
@@ -74,8 +73,7 @@ namespace MibeNix.CommonLib
                     await streamWriter.WriteLineAsync(message);
 
                     // Read the response
-                    string response = await streamReader.ReadLineAsync();
-                    return response;
+                    return await streamReader.ReadLineAsync();
 
                 }
             }
@@ -103,13 +101,13 @@ namespace MibeNix.CommonLib
             // sent becomes "_service=<name>".
             switch (action)
             {
-                case (ServiceUtil.ServiceAction.Start):
+                case ServiceUtil.ServiceAction.Start:
                     takeAction = "start";
                     break;
-                case (ServiceUtil.ServiceAction.Stop):
+                case ServiceUtil.ServiceAction.Stop:
                     takeAction = "stop";
                     break;
-                case (ServiceUtil.ServiceAction.Restart):
+                case ServiceUtil.ServiceAction.Restart:
                     takeAction = "restart";
                     break;
             }
@@ -136,8 +134,7 @@ namespace MibeNix.CommonLib
             // Administrators manage the service directly here, without the pipe. The result is
             // whatever ServiceUtil.ManageService reports.
             ILogger appLogger = new Logger();
-            bool isRemoved = await ServiceUtil.ManageService(ServiceName, action, appLogger);
-            return isRemoved;
+            return await ServiceUtil.ManageService(ServiceName, action, appLogger);
         }
 
 
