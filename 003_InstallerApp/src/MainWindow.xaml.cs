@@ -443,8 +443,7 @@ namespace InstallerApp
                     async () =>
                     {
                         UpdateProgress(20);
-                        var result = await Task.Run(() => CheckIfDirectoryEmpty(programFilesPath));
-                        return result;
+                        return await Task.Run(() => CheckIfDirectoryEmpty(programFilesPath));
                     }),
                      // pasivní custm funkce
                      new InstallStep(localization.GetInstallationString("steps.check_previous"),false, async () =>
@@ -467,24 +466,24 @@ namespace InstallerApp
 
 
                                  // zkopírování MSI
-                                 var _msiPath = Path.Combine(Path.GetTempPath(), "lecacyPririrex.msi");
+                                 var msiPath = Path.Combine(Path.GetTempPath(), "lecacyPririrex.msi");
 
                                  // msiexec needs a file path, so the embedded package is first
                                  // copied to the temp folder. A missing resource throws with the
                                  // list of resource names that do exist.
-                                 Assembly _ass1 = Assembly.GetExecutingAssembly();
-                                 using (var src = _ass1.GetManifestResourceStream("MibeNix.Installer.legacyPririrex.msi"))
+                                 Assembly assembly = Assembly.GetExecutingAssembly();
+                                 using (var src = assembly.GetManifestResourceStream("MibeNix.Installer.legacyPririrex.msi"))
                                  {
                                      if (src == null)
                                          throw new InvalidOperationException(
-                                             localization.GetErrorString("embedded_resource_not_found", string.Join(", ", _ass1.GetManifestResourceNames())));
-                                     using (var dst = File.Create(_msiPath))
+                                             localization.GetErrorString("embedded_resource_not_found", string.Join(", ", assembly.GetManifestResourceNames())));
+                                     using (var dst = File.Create(msiPath))
                                          src.CopyTo(dst);
                                  }
 
 
                                  //zkusí se msiexce pro využití stávající odinstalace
-                                 if (File.Exists(_msiPath))
+                                 if (File.Exists(msiPath))
                                  {
                                      // /x uninstalls using the copied package, /qn runs with no UI
                                      // and /norestart suppresses a reboot. The exit code is not
@@ -497,7 +496,7 @@ namespace InstallerApp
                                              StartInfo = new ProcessStartInfo
                                              {
                                                  FileName = "msiexec.exe",
-                                                 Arguments = $"/x \"{_msiPath}\" /qn /norestart",
+                                                 Arguments = $"/x \"{msiPath}\" /qn /norestart",
                                                  UseShellExecute = false,
                                                  CreateNoWindow = true,
                                                  WindowStyle = ProcessWindowStyle.Hidden,
@@ -576,9 +575,9 @@ namespace InstallerApp
                                  {
                                      RegUnlocker.TakeOwnershipThenAclViaReginiAndDelete(@"SYSTEM\CurrentControlSet\Services\ValneLin PririRex Module");
                                  }
-                                 catch (Exception restry)
+                                 catch (Exception ex)
                                  {
-                                     LogError($"Failed to delete registry entry: {restry.Message}");
+                                     LogError($"Failed to delete registry entry: {ex.Message}");
                                  }
                              }
                          }
@@ -591,9 +590,7 @@ namespace InstallerApp
                     {
                         UpdateProgress(25);
                         // Kontrola do verze a instalace
-                        var versionStatus = await FindInstalledVersionsAsync(programFilesPath);
-                        
-                        return versionStatus;
+                        return await FindInstalledVersionsAsync(programFilesPath);
                     }),
                     
                     new InstallStep(localization.GetInstallationString("steps.create_folder"), true, async () =>
