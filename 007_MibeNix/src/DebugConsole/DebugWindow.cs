@@ -47,6 +47,5 @@ public static class DebugWindow
 
         // Test Console Output
         Console.WriteLine("Debug Console");
-        return;
     }
 }

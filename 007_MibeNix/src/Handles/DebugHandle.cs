@@ -10,6 +10,5 @@ public static class DebugHandle
     public static void DebugConsole()
     {
         Console.WriteLine("Debug Console handle: Open");
-        return;
     }
 }
