@@ -1,6 +1,4 @@
-using MibeNix.Handles;
 using System;
-using System.Media;
 
 namespace MibeNix.DataLib
 {
@@ -31,7 +29,7 @@ namespace MibeNix.DataLib
         /// </summary>
         public static long systemMemory { get; set; } = 0;
         public static string systemMemoryGB { get; set; } = "";
-        public static string systemManifacturer { get; set; } = "";
+        public static string systemManufacturer { get; set; } = "";
         public static string systemModel { get; set; } = "";
     }
 }

@@ -1,6 +1,3 @@
-using MibeNix.Handles;
-using System.Media;
-
 namespace MibeNix.DataLib
 {
     public static class Env

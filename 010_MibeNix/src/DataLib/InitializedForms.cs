@@ -1,7 +1,5 @@
-using MibeNix.Handles;
 using System;
 using System.IO;
-using System.Media;
 
 namespace MibeNix.DataLib
 {

@@ -1,7 +1,5 @@
-using MibeNix.Handles;
 using System;
 using System.IO;
-using System.Media;
 
 namespace MibeNix.DataLib
 {
@@ -54,7 +52,7 @@ namespace MibeNix.DataLib
         public static bool stopServiceOnExit { get; set; } = false;
         public static string checkEmail { get; set; } = "";
         public static bool dwChecked { get; set; } = false;
-        public static string dwLastResut { get; set; } = "";
+        public static string dwLastResult { get; set; } = "";
         /// <summary>
         /// Compared against the active key to tell whether a real licence has been entered.
         /// </summary>

@@ -1,6 +1,4 @@
-using MibeNix.Handles;
 using System;
-using System.Media;
 
 namespace MibeNix.DataLib
 {

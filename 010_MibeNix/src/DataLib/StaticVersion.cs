@@ -1,7 +1,3 @@
-using MibeNix.Handles;
-using System;
-using System.Media;
-
 namespace MibeNix.DataLib
 {
     public static class StaticVersion

@@ -1,5 +1,4 @@
 using System;
-using System.Media;
 
 namespace MibeNix.Handles
 {

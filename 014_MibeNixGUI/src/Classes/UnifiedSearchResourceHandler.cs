@@ -47,10 +47,10 @@ namespace MibeNix.GUI.Classes
             Program.FrmN.Invoke(new System.Action(() =>
             {
                     PririRexData.dwChecked = true;
-                    PririRexData.dwLastResut = body;
+                    PririRexData.dwLastResult = body;
                     // An empty body is stored as "OK", so readers cannot tell an empty response
                     // from a literal "OK".
-                    if (body == "") { PririRexData.dwLastResut = "OK"; }
+                    if (body == "") { PririRexData.dwLastResult = "OK"; }
             }));
         }
     }
