@@ -15,7 +15,7 @@ Public Module cDeviceID
 
 
             Dim sha256 As New SHA256CryptoServiceProvider
-            Dim hashdata() As Byte = sha256.ComputeHash(prov.GetBytes(Guid.NewGuid().ToString & Environment.MachineName.ToString & Guid.NewGuid.ToString))
+            Dim hashdata() As Byte = sha256.ComputeHash(prov.GetBytes(Guid.NewGuid().ToString & Environment.MachineName & Guid.NewGuid.ToString))
             Dim strResult As New StringBuilder()
             Dim strLen As Integer = hashdata.Length
 
@@ -37,7 +37,7 @@ Public Module cDeviceID
             Return strResult.ToString.ToUpper
 
         Catch ex As Exception
-            Log_Err("Failing to compute SHA Hash: " & ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace.ToString() & ")")
+            Log_Err("Failing to compute SHA Hash: " & ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace & ")")
             Return ""
         End Try
     End Function
@@ -51,7 +51,6 @@ Public Module cDeviceID
             Dim macid As String = ""
 
             Dim MasterID As String = ""
-            Dim sha As String = ""
 
             If cpuid = "" Then
                 macid = getMacAddress() 'If no CPU ID available, grab the MAC address
@@ -68,8 +67,7 @@ Public Module cDeviceID
                 Log_Err("Cannot generate DeviceID based on CPU nor MAC - maybe WMI broken.")
                 Return "NO_DEVICE_ID"
             Else
-                sha = CreateSHA(MasterID)
-                Return sha
+                Return CreateSHA(MasterID)
             End If
         Catch ex As Exception
             Log_Err("GenerateNewDeviceID - Failed generating device ID " & ex.Message)
@@ -97,7 +95,7 @@ Public Module cDeviceID
             Return mac
         Catch ex As Exception
             Log_Err("Failed to get Mac Address for Client.")
-            Log_Err(ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace.ToString() & ")")
+            Log_Err(ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace & ")")
             Return ""
         End Try
     End Function
@@ -118,7 +116,7 @@ Public Module cDeviceID
             Return procID
         Catch ex As Exception
             Log_Err("Failed to get Processor ID for Client.")
-            Log_Err(ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace.ToString() & ")")
+            Log_Err(ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace & ")")
             Return ""
         End Try
     End Function
@@ -148,7 +146,7 @@ Public Module cDeviceID
 
             Return strResult.ToString.ToUpper
         Catch ex As Exception
-            Log_Err("Failing to compute SHA Hash: " & ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace.ToString() & ")")
+            Log_Err("Failing to compute SHA Hash: " & ex.GetBaseException().Message & " (" & ex.GetBaseException().StackTrace & ")")
             Return ""
         End Try
     End Function

@@ -9,8 +9,7 @@ Public Module mFiles
         If File.Exists(filepath) Then
             Try
                 Using Reader As StreamReader = My.Computer.FileSystem.OpenTextFileReader(filepath)
-                    Dim _line As String = Reader.ReadToEnd
-                    Return _line
+                    Return Reader.ReadToEnd
                 End Using
             Catch ex As Exception
                 clog.Log_Err(ex.Message)

@@ -17,7 +17,7 @@ Public Module httpWebRequest
 
     Public JSON_TEXT As String = ""
 
-    Public Function AcceptAllCertifications(sender As Object, certification As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Net.Security.SslPolicyErrors) As Boolean
+    Public Function AcceptValidCertificates(sender As Object, certification As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = Net.Security.SslPolicyErrors.None
     End Function
 
@@ -112,7 +112,7 @@ Public Module httpWebRequest
             End If
 
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptValidCertificates
 
             Dim url As String = WebPanel & "/api/v1/clients/" & device_id & api_method
             Dim req As WebRequest = WebRequest.Create(url)
@@ -240,7 +240,7 @@ Public Module httpWebRequest
             CheckIfTesting()
 
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptValidCertificates
 
             Dim url As String = WebPanel & "/api/v1/p9_details?api_key=" & API_KEY & "&p9_device_id=" & device_id & "&p9_ci=" & cid
             Dim req As WebRequest = WebRequest.Create(url)
@@ -279,15 +279,13 @@ Public Module httpWebRequest
 
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptValidCertificates
 
             Dim url As String = WebPanel & "/api/v1/version"
 
             Dim myWebClient As New WebClient()
 
-            Dim response As String = myWebClient.DownloadString(url)
-
-            Return response
+            Return myWebClient.DownloadString(url)
         Catch ex As Exception
             clog.Log_Err("getLatestAvailableVersion: " + ex.Message)
             Return ""
@@ -300,15 +298,13 @@ Public Module httpWebRequest
 
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptValidCertificates
 
             Dim url As String = WebPanel & "/api/v1/clients/" & device_id & "/code"
 
             Dim myWebClient As New WebClient()
 
-            Dim response As String = myWebClient.DownloadString(url)
-
-            Return response
+            Return myWebClient.DownloadString(url)
         Catch ex As Exception
             clog.Log_Err("SendDisableCode: " + ex.Message)
             Return ex.Message
@@ -321,15 +317,13 @@ Public Module httpWebRequest
 
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
-            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAllCertifications
+            ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptValidCertificates
 
             Dim url As String = WebPanel & "/api/v1/clients/" & device_id & "?api_key=" & API_KEY
 
             Dim myWebClient As New WebClient()
 
-            Dim response As String = myWebClient.DownloadString(url)
-
-            Return response
+            Return myWebClient.DownloadString(url)
         Catch ex As Exception
             clog.Debug_Log("getRESTApi ERROR: " & WebPanel & "/api/v1/clients/" & device_id)
             clog.Debug_Log("getRESTApi ERROR: " & ex.Message)
