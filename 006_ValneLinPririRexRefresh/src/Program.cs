@@ -1,6 +1,5 @@
 using ValneLin.PririRex.Refresh.RefreshHandle;
 using System;
-using System.Data.SQLite;
 using System.Diagnostics;
 using ValneLin.PririRex.Common.logfunctions;
 
@@ -15,11 +14,10 @@ namespace ValneLin.PririRex.Refresh
         {
             try
             {
-                Process[] objProceses;
-                objProceses = Process.GetProcessesByName("pririrex.service");
+                Process[] processes = Process.GetProcessesByName("pririrex.service");
                 // With no process of that name the array is empty, so indexing throws and the
                 // catch logs it; only the first match is killed.
-                objProceses[0].Kill();
+                processes[0].Kill();
                 clog.Log_Write("Refresh Success");
             }
             catch (Exception ex)
