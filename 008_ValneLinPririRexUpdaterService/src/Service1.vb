@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 Public Class Service1
 
     Dim chktimer As New System.Timers.Timer
-    Private Function CheckConection() As Boolean
+    Private Function CheckConnection() As Boolean
         If My.Computer.Network.IsAvailable = True Then
             Return True
         Else
@@ -15,7 +15,7 @@ Public Class Service1
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         Try
-            If CheckConection() = True Then
+            If CheckConnection() Then
                 ' The check runs beside OnStart, which must return within the service start
                 ' timeout; the service stops when the check ends.
                 Threading.Tasks.Task.Run(Sub()
@@ -27,7 +27,7 @@ Public Class Service1
 
                 chktimer.Enabled = True
                 chktimer.Interval = 300000 '5 min
-                AddHandler chktimer.Elapsed, AddressOf CheckConectionTimer
+                AddHandler chktimer.Elapsed, AddressOf CheckConnectionTimer
                 chktimer.Start()
 
             End If
@@ -40,8 +40,8 @@ Public Class Service1
         End If
     End Sub
 
-    Private Sub CheckConectionTimer(sender As Object, e As System.Timers.ElapsedEventArgs)
-        If CheckConection() = True Then
+    Private Sub CheckConnectionTimer(sender As Object, e As System.Timers.ElapsedEventArgs)
+        If CheckConnection() Then
             chktimer.Stop()
             CheckUpdates()
             chktimer.Enabled = False
@@ -115,9 +115,7 @@ Public Class Service1
     Private Function Parse_Version(stringreader As String) As String
         Try
             Dim obj As JObject = JObject.Parse(stringreader)
-            Dim version As String = CStr(obj("version"))
-
-            Return version
+            Return CStr(obj("version"))
         Catch ex As Exception
             Common.logfunctions.clog.Log_Err("Could not parse version")
             Common.logfunctions.clog.Log_Err(ex.Message)
