@@ -104,7 +104,7 @@ Partial Class frmMainGUI
         Me.ListView2 = New System.Windows.Forms.ListView()
         Me.ColumnHeader9 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.ColumnHeader10 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
-        Me.listAttemps = New System.Windows.Forms.ListView()
+        Me.listAttempts = New System.Windows.Forms.ListView()
         Me.ColumnHeader11 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.ColumnHeader12 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
         Me.groupSettings = New System.Windows.Forms.GroupBox()
@@ -435,7 +435,7 @@ Partial Class frmMainGUI
         'groupBlocked
         '
         Me.groupBlocked.Controls.Add(Me.GroupBox3)
-        Me.groupBlocked.Controls.Add(Me.listAttemps)
+        Me.groupBlocked.Controls.Add(Me.listAttempts)
         Me.groupBlocked.Location = New System.Drawing.Point(801, 107)
         Me.groupBlocked.Name = "groupBlocked"
         Me.groupBlocked.Size = New System.Drawing.Size(325, 248)
@@ -475,19 +475,19 @@ Partial Class frmMainGUI
         '
         Me.ColumnHeader10.Width = 190
         '
-        'listAttemps
+        'listAttempts
         '
-        Me.listAttemps.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader11, Me.ColumnHeader12})
-        Me.listAttemps.FullRowSelect = True
-        Me.listAttemps.GridLines = True
-        Me.listAttemps.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.None
-        Me.listAttemps.HideSelection = False
-        Me.listAttemps.Location = New System.Drawing.Point(10, 19)
-        Me.listAttemps.Name = "listAttemps"
-        Me.listAttemps.Size = New System.Drawing.Size(306, 223)
-        Me.listAttemps.TabIndex = 0
-        Me.listAttemps.UseCompatibleStateImageBehavior = False
-        Me.listAttemps.View = System.Windows.Forms.View.Details
+        Me.listAttempts.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader11, Me.ColumnHeader12})
+        Me.listAttempts.FullRowSelect = True
+        Me.listAttempts.GridLines = True
+        Me.listAttempts.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.None
+        Me.listAttempts.HideSelection = False
+        Me.listAttempts.Location = New System.Drawing.Point(10, 19)
+        Me.listAttempts.Name = "listAttempts"
+        Me.listAttempts.Size = New System.Drawing.Size(306, 223)
+        Me.listAttempts.TabIndex = 0
+        Me.listAttempts.UseCompatibleStateImageBehavior = False
+        Me.listAttempts.View = System.Windows.Forms.View.Details
         '
         'ColumnHeader11
         '
@@ -750,7 +750,7 @@ Partial Class frmMainGUI
     Friend WithEvents ListView2 As System.Windows.Forms.ListView
     Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
     Friend WithEvents ColumnHeader10 As System.Windows.Forms.ColumnHeader
-    Friend WithEvents listAttemps As System.Windows.Forms.ListView
+    Friend WithEvents listAttempts As System.Windows.Forms.ListView
     Friend WithEvents ColumnHeader11 As System.Windows.Forms.ColumnHeader
     Friend WithEvents ColumnHeader12 As System.Windows.Forms.ColumnHeader
     Friend WithEvents groupSettings As System.Windows.Forms.GroupBox

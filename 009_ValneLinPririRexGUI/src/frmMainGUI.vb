@@ -8,7 +8,7 @@ Public Class frmMainGUI
     Dim loadedstrings As String() = CultureInformation.LoadStrings()
     Dim status As Boolean
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMainGUI_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
 
 
@@ -92,25 +92,25 @@ Public Class frmMainGUI
 
             ' ListView.Clear also removes the columns, so they are re-added here. A list that is
             ' already empty keeps the designer's columns and widths.
-            If Me.listAttemps.Items.Count <> 0 Then
-                Me.listAttemps.Clear()
-                Me.listAttemps.Columns.Add("Date").Width = 120
-                Me.listAttemps.Columns.Add("Application").Width = 400
+            If Me.listAttempts.Items.Count <> 0 Then
+                Me.listAttempts.Clear()
+                Me.listAttempts.Columns.Add("Date").Width = 120
+                Me.listAttempts.Columns.Add("Application").Width = 400
             End If
-            Dim blocked_attemps = parsedata("blocked_attempts")
+            Dim blockedAttempts = parsedata("blocked_attempts")
 
-            For Each item In blocked_attemps
-                Dim attemp = Newtonsoft.Json.Linq.JObject.Parse(item.ToString())
+            For Each item In blockedAttempts
+                Dim attempt = Newtonsoft.Json.Linq.JObject.Parse(item.ToString())
 
-                Dim date_ As String = attemp("created_at")
-                Dim program_ As String = attemp("program")
+                Dim date_ As String = attempt("created_at")
+                Dim program_ As String = attempt("program")
 
-                Me.listAttemps.Items.Add(date_).SubItems.Add(program_)
+                Me.listAttempts.Items.Add(date_).SubItems.Add(program_)
             Next
 
 
         Catch ex As Exception
-            clog.Log_Err("ParseData - blocked_attemps - " + ex.Message)
+            clog.Log_Err("ParseData - blocked_attempts - " + ex.Message)
         End Try
         Try
 
@@ -122,10 +122,10 @@ Public Class frmMainGUI
             Dim history = parsedata("events")
 
             For Each item In history
-                Dim historyp = Newtonsoft.Json.Linq.JObject.Parse(item.ToString())
+                Dim historyEntry = Newtonsoft.Json.Linq.JObject.Parse(item.ToString())
 
-                Dim date_ As String = historyp("created_at")
-                Dim type_ As String = historyp("type")
+                Dim date_ As String = historyEntry("created_at")
+                Dim type_ As String = historyEntry("type")
 
                 Me.listHistory.Items.Add(date_).SubItems.Add(type_)
             Next
@@ -289,10 +289,10 @@ Public Class frmMainGUI
     End Sub
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
-        If Me.listAttemps.Items.Count <> 0 Then
-            Me.listAttemps.Clear()
-            Me.listAttemps.Columns.Add("Date").Width = 120
-            Me.listAttemps.Columns.Add("Application").Width = 400
+        If Me.listAttempts.Items.Count <> 0 Then
+            Me.listAttempts.Clear()
+            Me.listAttempts.Columns.Add("Date").Width = 120
+            Me.listAttempts.Columns.Add("Application").Width = 400
         End If
         groupBlocked.Visible = True
         groupBlocked.Top = 107
@@ -335,7 +335,7 @@ Public Class frmMainGUI
     ''' Wired to Click rather than CheckedChanged, so setting Checked in code does not fire it.
     ''' Unticking does nothing here; disabling goes through LinkLabel1.
     ''' </summary>
-    Private Sub chkActive_CheckedChanged(sender As Object, e As EventArgs) Handles chkActive.Click
+    Private Sub chkActive_Click(sender As Object, e As EventArgs) Handles chkActive.Click
         If chkActive.Checked = True Then
             ActivateProtection()
         End If

@@ -47,7 +47,7 @@ Public Class MainWindowTests
         Assert.Equal("user@example.com", Column(status, 1)(1))
         Assert.Equal("True", Column(status, 1)(3))
         Assert.Equal({"teamviewer.exe"}, Column(Find(Of ListView)(form, "ListWhitelist"), 0))
-        Assert.Equal({"anydesk.exe"}, Column(Find(Of ListView)(form, "listAttemps"), 1))
+        Assert.Equal({"anydesk.exe"}, Column(Find(Of ListView)(form, "listAttempts"), 1))
         Assert.Contains("alert_open", Column(Find(Of ListView)(form, "listHistory"), 1))
         Assert.True(Find(Of CheckBox)(form, "chkActive").Checked)
 
@@ -79,7 +79,7 @@ Public Class MainWindowTests
         Assert.False(link.Enabled)
 
         active.Checked = True
-        Raise(form, "chkActive_CheckedChanged", EventArgs.Empty)
+        Raise(form, "chkActive_Click", EventArgs.Empty)
         Assert.True(CBool(DeviceInfo(id)("active")))
         Assert.False(active.Enabled)
         Assert.True(link.Enabled)
