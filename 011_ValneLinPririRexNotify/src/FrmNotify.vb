@@ -1,5 +1,5 @@
 Public Class FrmNotify
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FrmNotify_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             ' A Stopwatch timestamp of 120 seconds or less counts as just after boot, so nothing
             ' is shown.
@@ -15,11 +15,7 @@ Public Class FrmNotify
     End Sub
 
     Private Function GetSystemUptime()
-        Dim timestamp As Long = Stopwatch.GetTimestamp()
-        Dim secondsSinceStart As Double = CDbl(timestamp) / CDbl(Stopwatch.Frequency)
-
-        Dim timeSpanSinceStart As TimeSpan = TimeSpan.FromSeconds(secondsSinceStart)
-        Return timeSpanSinceStart.TotalSeconds
+        Return Stopwatch.GetTimestamp() / Stopwatch.Frequency
     End Function
 
     Private Sub MainFunc()

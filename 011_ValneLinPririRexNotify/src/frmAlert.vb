@@ -24,12 +24,12 @@ Public Class frmAlert
 
         ' The string needs at least four period-separated parts or indexing throws; only the first
         ' sentence is bold.
-        Dim words2 As String() = Split(onScreenText, ".")
+        Dim sentences As String() = Split(onScreenText, ".")
 
         RichTextBox1.SelectionFont = New Font(RichTextBox1.Font, FontStyle.Bold)
-        RichTextBox1.AppendText(words2(0) + ".")
+        RichTextBox1.AppendText(sentences(0) + ".")
         RichTextBox1.SelectionFont = New Font(RichTextBox1.Font, FontStyle.Regular)
-        RichTextBox1.AppendText(words2(1) + "." + words2(2) + "." + words2(3) + ".")
+        RichTextBox1.AppendText(sentences(1) + "." + sentences(2) + "." + sentences(3) + ".")
 
         RichTextBox1.ReadOnly = True
 
