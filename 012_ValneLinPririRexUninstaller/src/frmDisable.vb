@@ -54,7 +54,7 @@ Public Class frmDisable
 	Dim dont_close As String
 	Dim deviceId As String
 
-	Private Sub Form3_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+	Private Sub frmDisable_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
 		Dim cmds() As String
 		cmds = Environment.GetCommandLineArgs
@@ -93,7 +93,7 @@ Public Class frmDisable
 			If item = "--disable-only" Then buninstall = False
 		Next
 
-		If buninstall = True Then
+		If buninstall Then
 			requeststring = "Uninstall"
 			warning = uninstall_warning
 			understand = uninstall_understand
@@ -196,7 +196,7 @@ Public Class frmDisable
     End Sub
 
     'SAFETY FIRST (ENGLISH)
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles BtnProceed.Click
+    Private Sub BtnProceed_Click(sender As Object, e As EventArgs) Handles BtnProceed.Click
         Panel1.Visible = False
 		ChangeWindow()
 		Panel2.Visible = True
@@ -207,7 +207,7 @@ Public Class frmDisable
     End Sub
 
     'LAST CHANCE (RISK) (ENGLISH)
-    Private Sub Button4_Click_1(sender As Object, e As EventArgs) Handles btnUnderstand.Click
+    Private Sub btnUnderstand_Click(sender As Object, e As EventArgs) Handles btnUnderstand.Click
 		Panel2.Visible = False
 		ChangeWindow()
 
@@ -230,7 +230,7 @@ Public Class frmDisable
     End Sub
 
     'ENTER CODE (ENGLISH)
-    Private Sub Button8_Click_1(sender As Object, e As EventArgs) Handles btnDisable.Click
+    Private Sub btnDisable_Click(sender As Object, e As EventArgs) Handles btnDisable.Click
         Dim success As String
 
         ' MaxLength is 8, so this rejects only shorter input. Whether the characters are valid is
@@ -261,7 +261,7 @@ Public Class frmDisable
             dontminimize = False
 
             ' Sending Request to Support on Intercom
-            Dim intercom = httpWebRequest.getRESTApi(deviceId, $"alert|{requeststring}_success".ToLower, "", "", intercom_safe)
+            httpWebRequest.getRESTApi(deviceId, $"alert|{requeststring}_success".ToLower, "", "", intercom_safe)
             Log_Write($"{requeststring} in process message sent to ValneLin Support.")
 
         Else
@@ -282,7 +282,7 @@ Public Class frmDisable
     End Sub
 
     'CLOSE WINDOW AFTER DEACTIVATION
-    Private Sub btcClose(sender As Object, e As EventArgs) Handles btnClose.Click
+    Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
 		' Minimizing leaves the countdown running.
 		Me.WindowState = FormWindowState.Minimized
     End Sub
@@ -327,10 +327,10 @@ Public Class frmDisable
 	End Sub
 
 	'SAFETY FIRST (ENGLISH) - NOT SURE BTN
-	Private Sub Button6_Click(sender As Object, e As EventArgs) Handles btnUnsure.Click
+	Private Sub btnUnsure_Click(sender As Object, e As EventArgs) Handles btnUnsure.Click
 
 		'send message to support on intercom
-		Dim intercom = httpWebRequest.getRESTApi(deviceId, $"alert|{requeststring}".ToLower, "", "", intercom_unsure)
+		httpWebRequest.getRESTApi(deviceId, $"alert|{requeststring}".ToLower, "", "", intercom_unsure)
 
 		Log_Write(String.Format("Client is not sure if he wants to {0}, message sent to ValneLin Support on Intercom.", requeststring))
 		MessageBox.Show(deactivate_messagebox)
