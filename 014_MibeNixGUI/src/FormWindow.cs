@@ -15,12 +15,12 @@ namespace MibeNix.GUI
         /// </summary>
         public static async Task SafeInvokeAsync(Action action)
         {
-            if (Program.FrmN.InvokeRequired)
+            if (Program.MainForm.InvokeRequired)
             {
                 //Set Value to Invoke method
                 await Task.Run(() =>
                 {
-                    return Program.FrmN.BeginInvoke(action);
+                    return Program.MainForm.BeginInvoke(action);
                 });
             }
             else
@@ -33,19 +33,19 @@ namespace MibeNix.GUI
         {
             // The window is restored from minimized even when pop-ups are disabled; with them
             // enabled, the branch below restores it and brings it to the front.
-            if (InitializedForms.disablePopups) Program.FrmN.WindowState = FormWindowState.Normal;
+            if (InitializedForms.disablePopups) Program.MainForm.WindowState = FormWindowState.Normal;
             if (!InitializedForms.disablePopups)
             {
-                if (Program.FrmN.WindowState == FormWindowState.Minimized)
+                if (Program.MainForm.WindowState == FormWindowState.Minimized)
                 {
                     //Makes form transparent
-                    Program.FrmN.Opacity = 0;
+                    Program.MainForm.Opacity = 0;
                     //THEN make form normal
-                    Program.FrmN.WindowState = FormWindowState.Normal;
-                    Program.FrmN.BringToFront();
-                    Program.FrmN.Focus();
-                    Program.FrmN.Invalidate();
-                    Program.FrmN.Refresh();
+                    Program.MainForm.WindowState = FormWindowState.Normal;
+                    Program.MainForm.BringToFront();
+                    Program.MainForm.Focus();
+                    Program.MainForm.Invalidate();
+                    Program.MainForm.Refresh();
                     // The embedded browser view may not exist yet, so it is focused and redrawn
                     // only when it has been created.
                     if (CefSettingsCallbacks.cefMain != null)
@@ -55,16 +55,16 @@ namespace MibeNix.GUI
                         CefSettingsCallbacks.cefMain.Invalidate();
                     }
 
-                    Program.FrmN.Opacity = 1; //Makes form visible again after de-minimizing it.
+                    Program.MainForm.Opacity = 1; //Makes form visible again after de-minimizing it.
                 }
                 else
                 {
                     //Make the window toggle back and forth like a modal form without being one.
-                    Program.FrmN.TopMost = true;
+                    Program.MainForm.TopMost = true;
                     // Setting TopMost briefly lifts the window above other applications. Clearing
                     // it straight after stops the window from staying pinned on top.
-                    Program.FrmN.BringToFront();
-                    Program.FrmN.TopMost = false;
+                    Program.MainForm.BringToFront();
+                    Program.MainForm.TopMost = false;
                 }
             }
         }

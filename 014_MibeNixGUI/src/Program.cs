@@ -26,7 +26,7 @@ namespace MibeNix.GUI
     public static class Program
     {
         public const string PipeName = "PririRexPipe";
-        public static Form FrmN { get; private set; }
+        public static Form MainForm { get; private set; }
         static readonly CancellationTokenSource pipeCts = new CancellationTokenSource();
 
         [STAThread]
@@ -48,14 +48,14 @@ namespace MibeNix.GUI
             CheckEnv.checkEnvironment();
             Cef.Initialize(new CefSettings { CachePath = Path.Combine(PririRexData.ASDataFolder, "cache") });
             Application.EnableVisualStyles();
-            FrmN = new Form { Text = "ValneLin PririRex", Size = new Size(1100, 720), StartPosition = FormStartPosition.CenterScreen };
-            if (Has("/minimized")) FrmN.WindowState = FormWindowState.Minimized;
+            MainForm = new Form { Text = "ValneLin PririRex", Size = new Size(1100, 720), StartPosition = FormStartPosition.CenterScreen };
+            if (Has("/minimized")) MainForm.WindowState = FormWindowState.Minimized;
             CefSettingsCallbacks.cefMain = new ChromiumWebBrowser(Env.ActiveWebUIUrl) { Dock = DockStyle.Fill, RequestHandler = new BrowserRequestHandler() };
-            FrmN.Controls.Add(CefSettingsCallbacks.cefMain);
+            MainForm.Controls.Add(CefSettingsCallbacks.cefMain);
 
             FunctionInvoker.RegisterType<GuiOps>();
-            FrmN.Load += (s, e) => Task.Run(() => RunPipeServer(pipeCts.Token));
-            Application.Run(FrmN);
+            MainForm.Load += (s, e) => Task.Run(() => RunPipeServer(pipeCts.Token));
+            Application.Run(MainForm);
             CancelPipeOperations();
             Cef.Shutdown();
         }
@@ -103,7 +103,7 @@ namespace MibeNix.GUI
                         string name = colon < 0 ? call : call.Substring(0, colon);
                         string[] parameters = colon < 0 ? null : call.Substring(colon + 1).Split(new[] { "::" }, StringSplitOptions.None);
                         // The functions work on the window, so they run on its thread.
-                        var (status, result) = ((string, string))FrmN.Invoke(new Func<(string, string)>(() => FunctionInvoker.Invoke(name, parameters)));
+                        var (status, result) = ((string, string))MainForm.Invoke(new Func<(string, string)>(() => FunctionInvoker.Invoke(name, parameters)));
                         answer = status == "ok" ? result ?? "ok" : status;
                     }
                     writer.WriteLine(answer);

@@ -42,9 +42,9 @@ namespace MibeNix.GUI.Classes
 
             string body = Encoding.UTF8.GetString(buffer.ToArray());
 
-            // Writes the shared state on the UI thread of Program.FrmN; Invoke blocks this CEF
+            // Writes the shared state on the UI thread of Program.MainForm; Invoke blocks this CEF
             // thread until that finishes.
-            Program.FrmN.Invoke(new System.Action(() =>
+            Program.MainForm.Invoke(new System.Action(() =>
             {
                     PririRexData.dwChecked = true;
                     PririRexData.dwLastResult = body;
