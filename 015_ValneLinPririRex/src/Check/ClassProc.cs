@@ -37,29 +37,29 @@ namespace ValneLin.PririRex.Check
 
             if (process.ProcessName == string.Empty)
                 return;
-            foreach (ProcessThread pT in process.Threads)
+            foreach (ProcessThread thread in process.Threads)
             {
 
 
-                IntPtr pOpenThread = OpenThread(ThreadAccess.SUSPEND_RESUME, false, (uint)pT.Id);
+                IntPtr threadHandle = OpenThread(ThreadAccess.SUSPEND_RESUME, false, (uint)thread.Id);
 
                 // Threads that have exited or cannot be opened are skipped.
-                if (pOpenThread == IntPtr.Zero)
+                if (threadHandle == IntPtr.Zero)
                 {
                     continue;
                 }
 
-                var SuspendCount = 0;
+                var suspendCount = 0;
                 // ResumeThread returns the suspend count before the call, so looping until it
                 // returns 0, or -1 on failure, clears nested suspends; a count of 3 takes calls
                 // returning 3, 2, 1, 0.
                 do
                 {
-                    SuspendCount = ResumeThread(pOpenThread);
-                } while (SuspendCount > 0);
+                    suspendCount = ResumeThread(threadHandle);
+                } while (suspendCount > 0);
 
                 // Closed for each thread so no handle stays open after the loop.
-                CloseHandle(pOpenThread);
+                CloseHandle(threadHandle);
             }
         }
     }

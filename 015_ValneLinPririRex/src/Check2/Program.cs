@@ -113,7 +113,7 @@ namespace ValneLin.PririRex.Check2
                     Process.Start(AppDomain.CurrentDomain.BaseDirectory + "pririrex.installer.exe");
                     return;
                 }
-                Common.logfunctions.clog.Log_Err("pririrex.check: Failed to get Service registy path " + ex.GetBaseException().Message + "(" + ex.GetBaseException().StackTrace.ToString() + ")");
+                Common.logfunctions.clog.Log_Err("pririrex.check: Failed to get Service registy path " + ex.GetBaseException().Message + "(" + ex.GetBaseException().StackTrace + ")");
             }
         }
 
