@@ -18,9 +18,6 @@ namespace ValneLin.PririRex.Configure
 
     #endregion
 
-    #region
-    #endregion
-
     public partial class frmStart : Form
     {
         #region
@@ -42,8 +39,7 @@ namespace ValneLin.PririRex.Configure
         {
             // The form's controls are built only when some network interface is available.
             // Registration needs the online service.
-            bool isconnected = NetworkInterface.GetIsNetworkAvailable();
-            if(isconnected == true)
+            if (NetworkInterface.GetIsNetworkAvailable())
             {
                 this.InitializeComponent();
             }
@@ -79,8 +75,7 @@ namespace ValneLin.PririRex.Configure
                     string name = cert.GetNameInfo(X509NameType.SimpleName, false);
                     if (name != null)
                     {
-                        string[] cidfrom = name.Split('.');
-                        return cidfrom[0];
+                        return name.Split('.')[0];
                     }
                     else
                     {
@@ -160,8 +155,7 @@ namespace ValneLin.PririRex.Configure
                 {
                     // This is one implementation of the abstract class SHA1.
                     byte[] result = sha1.ComputeHash(bytes);
-                    string p9deviceid = BitConverter.ToString(result).Replace("-", "").ToLower();
-                    return p9deviceid;
+                    return BitConverter.ToString(result).Replace("-", "").ToLower();
                 }
             }
             catch (Exception ex)
@@ -290,7 +284,7 @@ namespace ValneLin.PririRex.Configure
                     Common.logfunctions.clog.Log_Write("Configure program started under SYSTEM permissions, will silently configure");
                     if (email != null)
                     {
-                        SilentConfgure(email);
+                        SilentConfigure(email);
                     }
                     else
                     {
@@ -327,7 +321,7 @@ namespace ValneLin.PririRex.Configure
                 return null;
             }
         }
-        private void SilentConfgure(string email)
+        private void SilentConfigure(string email)
         {
             // Uses the device id read when the form was created, not the hash from GetDeviceID.
             string response = Common.webfunctions.httpWebRequest.getRESTApi(this.deviceId, "register", email, "", "");
@@ -402,8 +396,7 @@ namespace ValneLin.PririRex.Configure
                         catch (Exception exception)
                         {
                             Console.WriteLine(exception.Message);
-                            string message = this.loadedstrings[2];
-                            MessageBox.Show(message, this.APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                            MessageBox.Show(this.loadedstrings[2], this.APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information);
                         }
                         Application.Exit();
                         return;
@@ -432,8 +425,7 @@ namespace ValneLin.PririRex.Configure
                     catch (Exception exception2)
                     {
                         Console.WriteLine(exception2.Message);
-                        string message2 = this.loadedstrings[2];
-                        MessageBox.Show(message2, this.APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information);
+                        MessageBox.Show(this.loadedstrings[2], this.APP_TITLE, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     }
                     Application.Exit();
                     return;
