@@ -11,7 +11,7 @@ namespace ValneLin.PririRex.DebugTests
             string OSVersion = new Microsoft.VisualBasic.Devices.ComputerInfo().OSVersion;
             string OSName = new Microsoft.VisualBasic.Devices.ComputerInfo().OSFullName;
             string OSLanguage = CultureInformation.CultureUIName();
-            string OSArquitecture = Environment.Is64BitOperatingSystem ? "64" : "32";
+            string OSArchitecture = Environment.Is64BitOperatingSystem ? "64" : "32";
 
             decimal totalMemory = new Microsoft.VisualBasic.Devices.ComputerInfo().TotalPhysicalMemory;
 
@@ -36,7 +36,7 @@ namespace ValneLin.PririRex.DebugTests
 
             Console.WriteLine(string.Format("Windows Operating System:      {0}", (OSName + " (" + OSVersion + ")")));
             Console.WriteLine(string.Format("Operating System Language:     {0}", OSLanguage));
-            Console.WriteLine(string.Format("Operating System Arquitecture: {0}", OSArquitecture));
+            Console.WriteLine(string.Format("Operating System Arquitecture: {0}", OSArchitecture));
             Console.WriteLine(string.Format("Processor:                     {0}", GetProcessor()));
             Console.WriteLine(string.Format("RAM:                           {0}", (ramInGB + " GB")));
             Console.WriteLine(string.Format("Powershell Version:            {0}", GetPWSVersion()));
