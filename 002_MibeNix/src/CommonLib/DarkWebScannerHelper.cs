@@ -116,7 +116,7 @@ namespace MibeNix.CommonLib
                     {
                         id = newId,
                         value = value,
-                        type = type,
+                        type = type.ToString(),
                         info = null,
                         status = "unchecked",
                         count = 0
@@ -134,7 +134,7 @@ namespace MibeNix.CommonLib
                     {
                         id = 1,
                         value = value,
-                        type = type,
+                        type = type.ToString(),
                         info = null,
                         status = "unchecked",
                         count = 0
