@@ -193,7 +193,6 @@ namespace DnsBlockerServer
         private static async Task LoadRulesAsync()
         {
             _domainRules = new Dictionary<string, List<string>>();
-            if (_domainRules.Count > 0) _domainRules.Clear();
             // Load main rules
             try
             {
@@ -320,7 +319,6 @@ namespace DnsBlockerServer
         private static void CompileRules()
         {
             _compiledRules = new List<CompiledRule>();
-            if (_compiledRules.Count > 0) _compiledRules.Clear();
             foreach (var category in _domainRules)
             {
                 foreach (string rule in category.Value)
@@ -471,10 +469,10 @@ namespace DnsBlockerServer
             try
             {
                 // Parse DNS query to get domain name
-                var domainName = ParseDnsQuery(query);
+                var parsedQuery = ParseDnsQuery(query);
                 // Packets that cannot be parsed are still relayed unchanged, so the client gets
                 // whatever the upstream server answers. They are not counted in the statistics.
-                if (domainName == null)
+                if (parsedQuery == null)
                 {
                     // Forward invalid queries to upstream
                     var invalidResponse = await ForwardQueryAsync(query);
@@ -489,17 +487,17 @@ namespace DnsBlockerServer
                 Interlocked.Increment(ref _totalQueries);
 
                 // Rule matching
-                var (isBlocked, matchedRule, appCategory) = IsBlockedWithRule(domainName.Domain);
+                var (isBlocked, matchedRule, appCategory) = IsBlockedWithRule(parsedQuery.Domain);
 
                 if (isBlocked)
                 {
                     // Handle blocked domain
                     Interlocked.Increment(ref _blockedQueries);
-                    LogBlockedDomain(domainName.Domain, clientEndPoint, matchedRule, appCategory);
+                    LogBlockedDomain(parsedQuery.Domain, clientEndPoint, matchedRule, appCategory);
 
                     // Only A queries get an address in the reply. Other types get back their own
                     // question with the header changed.
-                    var blockedResponse = CreateBlockedResponse(query, domainName);
+                    var blockedResponse = CreateBlockedResponse(query, parsedQuery);
                     if (blockedResponse != null)
                     {
                         await _server.SendAsync(blockedResponse, blockedResponse.Length, clientEndPoint);
