@@ -1,10 +1,6 @@
 using System;
 using System.IO;
-using System.Reflection.Emit;
-using System.Resources;
-using System.Runtime;
 using MibeNix.Handles;
-using Microsoft.Win32;
 
 namespace MibeNix.Service
 {
