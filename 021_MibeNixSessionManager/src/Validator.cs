@@ -188,7 +188,7 @@ namespace MibeNix.SessionManager
         {
             try
             {
-                var principal = Jwt.ValidateJwtToken(payload, Jwt.SigningSecret);
+                var principal = Jwt.ValidateJwtToken(payload, Jwt.sct);
                 if (principal == null) return "no principal";
                 IEnumerable<Claim> claims = principal.Claims;
 

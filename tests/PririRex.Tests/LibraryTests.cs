@@ -63,21 +63,21 @@ namespace PririRex.Tests
         public async Task TokensRoundTripAndBadOnesAreRefused()
         {
             string token = await Jwt.GenerateJwtToken("user-data", "device-1");
-            var principal = Jwt.ValidateJwtToken(token, Jwt.SigningSecret);
+            var principal = Jwt.ValidateJwtToken(token, Jwt.sct);
             Assert.Equal("user-data", principal.FindFirst(ClaimTypes.UserData).Value);
             Assert.Equal("device-1", principal.FindFirst(ClaimTypes.Thumbprint).Value);
 
             Assert.Null(Jwt.ValidateJwtToken(token, "<ANOTHER_SECRET_VALUE>"));
             string[] parts = token.Split('.');
             string tampered = parts[0] + "." + Base64UrlEncoder.Encode("{\"aud\":\"PririRex\",\"iss\":\"valnelin.com\",\"exp\":9999999999}") + "." + parts[2];
-            Assert.Null(Jwt.ValidateJwtToken(tampered, Jwt.SigningSecret));
+            Assert.Null(Jwt.ValidateJwtToken(tampered, Jwt.sct));
 
-            var key = new SigningCredentials(new SymmetricSecurityKey(Encoding.UTF8.GetBytes(Jwt.SigningSecret)), SecurityAlgorithms.HmacSha256);
+            var key = new SigningCredentials(new SymmetricSecurityKey(Encoding.UTF8.GetBytes(Jwt.sct)), SecurityAlgorithms.HmacSha256);
             string Make(string audience, DateTime expires) => new JwtSecurityTokenHandler().WriteToken(
                 new JwtSecurityToken("valnelin.com", audience, new[] { new Claim(ClaimTypes.UserData, "u") }, expires.AddDays(-1), expires, key));
-            Assert.Null(Jwt.ValidateJwtToken(Make("PririRex", DateTime.UtcNow.AddHours(-1)), Jwt.SigningSecret));
-            Assert.NotNull(Jwt.ValidateJwtToken(Make("PririRex", DateTime.UtcNow.AddMinutes(-10)), Jwt.SigningSecret));
-            Assert.Null(Jwt.ValidateJwtToken(Make("Other", DateTime.UtcNow.AddHours(1)), Jwt.SigningSecret));
+            Assert.Null(Jwt.ValidateJwtToken(Make("PririRex", DateTime.UtcNow.AddHours(-1)), Jwt.sct));
+            Assert.NotNull(Jwt.ValidateJwtToken(Make("PririRex", DateTime.UtcNow.AddMinutes(-10)), Jwt.sct));
+            Assert.Null(Jwt.ValidateJwtToken(Make("Other", DateTime.UtcNow.AddHours(1)), Jwt.sct));
         }
 
         [Fact]

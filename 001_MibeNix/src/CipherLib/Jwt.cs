@@ -19,7 +19,7 @@ namespace MibeNix.CipherLib
         /// The same value signs the tokens made by GenerateJwtToken. ValidateJwtToken only accepts
         /// them if the caller passes this value as secretKey.
         /// </summary>
-        public const string SigningSecret = "<JWT_SIGNING_SECRET>";
+        public const string sct = "<JWT_SIGNING_SECRET>";
 
         /// <summary>
         /// MinValue makes the first cache check fail, so the first call always queries the network.
@@ -42,7 +42,7 @@ namespace MibeNix.CipherLib
         public static async Task<string> GenerateJwtToken(string userdata, string deviceid)
         {
             // Get security key
-            var secretKey = new SymmetricSecurityKey(System.Text.Encoding.UTF8.GetBytes(SigningSecret));
+            var secretKey = new SymmetricSecurityKey(System.Text.Encoding.UTF8.GetBytes(sct));
             // Prepare secret key
             var signinCredentials = new SigningCredentials(secretKey, SecurityAlgorithms.HmacSha256);
 
@@ -270,7 +270,7 @@ namespace MibeNix.CipherLib
         /// <param name="secretKey"></param>
         public static ClaimsPrincipal? ValidateJwtToken(string token, string secretKey)
         {
-            // Must be the same secret that signed the token, e.g. SigningSecret for tokens made by
+            // Must be the same secret that signed the token, e.g. sct for tokens made by
             // GenerateJwtToken.
             var key = new SymmetricSecurityKey(Encoding.UTF8.GetBytes(secretKey));
 
@@ -298,7 +298,7 @@ namespace MibeNix.CipherLib
 
                 // If the network timestamp is enabled, use that instead of the local one.
 
-                long serverTimestamp = GetServerTime();
+                long serverTimestamp = GetServerTime() as long? ?? 0;
                 DateTime serverTime = ConvertUnixTimeToDateTime(serverTimestamp);
 
                 // Manually check if the token is valid
@@ -395,7 +395,7 @@ namespace MibeNix.CipherLib
             try
             {
                 var tokenHandler = new JwtSecurityTokenHandler();
-                long serverTimestamp = GetServerTime();
+                long serverTimestamp = GetServerTime() as long? ?? 0;
                 var serverTime = ConvertUnixTimeToDateTime(serverTimestamp);
 
                 // Manually check if the token is valid
