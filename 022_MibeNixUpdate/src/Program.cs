@@ -3,7 +3,6 @@ using System;
 using System.IO;
 using System.IO.Pipes;
 using System.ServiceProcess;
-using System.Reflection.Emit;
 using System.Runtime.InteropServices;
 using System.Threading;
 
@@ -54,7 +53,7 @@ namespace MibeNix.Update
                 {
                     Logger.error("Failed to rename 'current' to 'previous' in update attempt.");
                     startService();
-                    return 1  ;
+                    return 1;
                 }
                 Logger.debug("Renamed 'current' to 'previous'.");
                 Logger.debug("Renaming 'staging' to 'current' ...");
@@ -83,12 +82,12 @@ namespace MibeNix.Update
                 Logger.debug("Renamed 'staging' to 'current'.");
 
                 Logger.debug($"Starting the service...");
-                string s = "PririRex.Service";
+                string serviceName = "PririRex.Service";
                 // Small delay to allow service to start fully
                 System.Threading.Thread.Sleep(5000);
                 try
                 {
-                    using (var sc = new ServiceController(s))
+                    using (var sc = new ServiceController(serviceName))
                     {
                         var status = sc.Status;
                         // A running or starting service is stopped first; the wait below, also for
@@ -109,11 +108,11 @@ namespace MibeNix.Update
                 catch (InvalidOperationException ex) when (ex.InnerException is System.ComponentModel.Win32Exception)
                 {
                     // not installed
-                    Logger.error($"Service '{s}' not installed.");
+                    Logger.error($"Service '{serviceName}' not installed.");
                 }
                 catch (Exception ex)
                 {
-                    Logger.error($"Failed to restart service '{s}': {ex.Message}");
+                    Logger.error($"Failed to restart service '{serviceName}': {ex.Message}");
                 }
                 // sleep to allow service to fully start
                 System.Threading.Thread.Sleep(10000);
@@ -153,7 +152,7 @@ namespace MibeNix.Update
                     Logger.error($"Service not healthy: {resp.Result}");
                     try
                     {
-                        using (var sc = new ServiceController(s))
+                        using (var sc = new ServiceController(serviceName))
                         {
                             if (sc.Status == ServiceControllerStatus.Running)
                             {
@@ -165,7 +164,7 @@ namespace MibeNix.Update
                     }
                     catch (Exception ex)
                     {
-                        Logger.warning($"Failed to stop service '{s}': {ex.Message}");
+                        Logger.warning($"Failed to stop service '{serviceName}': {ex.Message}");
                         // attempt to remove protection first
                         try
                         {
