@@ -7,10 +7,6 @@ using ValneLin.PririRex.Common.logfunctions;
 using ValneLin.PririRex.Common.webfunctions;
 using ValneLin.PririRex.Common.DeviceIDFunctions;
 
-using System;
-using System.IO;
-using System.Runtime.Remoting.Messaging;
-
 namespace ValneLin.PririRex.CmdConfigure
 {
     /// <summary>
@@ -45,7 +41,7 @@ namespace ValneLin.PririRex.CmdConfigure
                 {
                     // Any exception from registration or the retry ends here, so the process never
                     // exits with an unhandled error.
-                    SilentConfgure(emailAdd, bypass);
+                    SilentConfigure(emailAdd, bypass);
                 }
                 catch (Exception e)
                 {
@@ -96,12 +92,11 @@ namespace ValneLin.PririRex.CmdConfigure
             }
         }
 
-        private static void SilentConfgure(string email, bool bypass)
+        private static void SilentConfigure(string email, bool bypass)
         {
             // Register with the API
-            string registerResult;
-            string _deviceID = cDeviceID.ReadDeviceID();
-            registerResult = httpWebRequest.getRESTApi(_deviceID, "register", email,"","");
+            string deviceId = cDeviceID.ReadDeviceID();
+            string registerResult = httpWebRequest.getRESTApi(deviceId, "register", email,"","");
 
             // The conflict is recognised only by this text in the service response.
             if (registerResult.Contains("Device already exists"))
@@ -155,7 +150,6 @@ namespace ValneLin.PririRex.CmdConfigure
                 // The raw service response is logged and printed as the reason.
                 clog.Log_Err("SilentConfigure: " + registerResult);
                 Console.WriteLine("Failed to configure: " + registerResult);
-                return;
                         
             }
 
